@@ -2118,7 +2118,7 @@ L1:
         End If
         sTmpImg = sImageFile
         If sImageDir <> "" Then
-            sTmpImg = sImageDir & "\" & sTmpImg
+            sTmpImg = sImageDir & Path.DirectorySeparatorChar & sTmpImg
         End If
         Dim fi As New FileInfo(sTmpImg)
         saveToFile(fi.FullName, "GIF")
