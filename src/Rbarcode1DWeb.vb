@@ -572,9 +572,9 @@ Public Class Rbarcode1DWeb
         code128BarsTable = Split("212222ü222122ü222221ü121223ü121322ü131222ü122213ü122312ü132212ü221213ü221312ü231212ü112232ü122132ü122231ü113222ü123122ü123221ü223211ü221132ü221231ü213212ü223112ü312131ü311222ü321122ü321221ü312212ü322112ü322211ü212123ü212321ü232121ü111323ü131123ü131321ü112313ü132113ü132311ü211313ü231113ü231311ü112133ü112331ü132131ü113123ü113321ü133121ü313121ü211331ü231131ü213113ü213311ü213131ü311123ü311321ü331121ü312113ü312311ü332111ü314111ü221411ü431111ü111224ü111422ü121124ü121421ü141122ü141221ü112214ü112412ü122114ü122411ü142112ü142211ü241211ü221114ü413111ü241112ü134111ü111242ü121142ü121241ü114212ü124112ü124211ü411212ü421112ü421211ü212141ü214121ü412121ü111143ü111341ü131141ü114113ü114311ü411113ü411311ü113141ü114131ü311141ü411131", "ü")
         code128BarsTableLen = 103
         'Table 128 starts here
-        barCode128TableA = Split(" ü!ü\""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\\ü]ü^ü_ü" & Chr(0) & Chr(1) & Chr(2) & Chr(3) & Chr(4) & Chr(5) & Chr(6) & Chr(7) & Chr(8) & Chr(9) & Chr(10) & Chr(11) & Chr(12) & Chr(13) & Chr(14) & Chr(15) & Chr(16) & Chr(17) & Chr(18) & Chr(19) & Chr(20) & Chr(21) & Chr(22) & Chr(23) & Chr(24) & Chr(25) & Chr(26) & Chr(27) & Chr(28) & Chr(29) & Chr(30) & Chr(31) & "_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü")
-        barCode128TableALen = 71
-        barCode128TableB = Split(" ü!ü\""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\\ü]ü^ü_ü`üaübücüdüeüfügühüiüjükülümünüoüpüqürüsütüuüvüwüxüyüzü{ü_92ü}ü~ü_95ü_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü")
+        barCode128TableA = Split(" ü!ü""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\ü]ü^ü_ü" & Chr(0) & "ü" & Chr(1) & "ü" & Chr(2) & "ü" & Chr(3) & "ü" & Chr(4) & "ü" & Chr(5) & "ü" & Chr(6) & "ü" & Chr(7) & "ü" & Chr(8) & "ü" & Chr(9) & "ü" & Chr(10) & "ü" & Chr(11) & "ü" & Chr(12) & "ü" & Chr(13) & "ü" & Chr(14) & "ü" & Chr(15) & "ü" & Chr(16) & "ü" & Chr(17) & "ü" & Chr(18) & "ü" & Chr(19) & "ü" & Chr(20) & "ü" & Chr(21) & "ü" & Chr(22) & "ü" & Chr(23) & "ü" & Chr(24) & "ü" & Chr(25) & "ü" & Chr(26) & "ü" & Chr(27) & "ü" & Chr(28) & "ü" & Chr(29) & "ü" & Chr(30) & "ü" & Chr(31) & "ü_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü")
+        barCode128TableALen = 103
+        barCode128TableB = Split(" ü!ü""ü#ü$ü%ü&ü'ü(ü)ü*ü+ü,ü-ü.ü/ü0ü1ü2ü3ü4ü5ü6ü7ü8ü9ü:ü;ü<ü=ü>ü?ü@üAüBüCüDüEüFüGüHüIüJüKüLüMüNüOüPüQüRüSüTüUüVüWüXüYüZü[ü\ü]ü^ü_ü`üaübücüdüeüfügühüiüjükülümünüoüpüqürüsütüuüvüwüxüyüzü{ü|ü}ü~ü" & Chr(127) & "ü_96ü_97ü_98ü_99ü_100ü_101ü_102", "ü")
         barCode128TableBLen = 103
         barCode128TableC = Split("00ü01ü02ü03ü04ü05ü06ü07ü08ü09ü10ü11ü12ü13ü14ü15ü16ü17ü18ü19ü20ü21ü22ü23ü24ü25ü26ü27ü28ü29ü30ü31ü32ü33ü34ü35ü36ü37ü38ü39ü40ü41ü42ü43ü44ü45ü46ü47ü48ü49ü50ü51ü52ü53ü54ü55ü56ü57ü58ü59ü60ü61ü62ü63ü64ü65ü66ü67ü68ü69ü70ü71ü72ü73ü74ü75ü76ü77ü78ü79ü80ü81ü82ü83ü84ü85ü86ü87ü88ü89ü90ü91ü92ü93ü94ü95ü96ü97ü98ü99ü_100ü_101ü_102", "ü")
         barCode128TableCLen = 103
@@ -1114,7 +1114,7 @@ L1:
             code = ConvertCharCode128(code)
             ' "_102" is drawn once, right after the start symbol, and takes position 1; data
             ' positions start at 2.
-            If i = 0 Then
+            If i = 0 And number_char_pos = 1 Then
                 number = ndxfiv(barCode128TableC, barCode128TableCLen, "_102")
                 DrawCode(g, "bwbwbw", code128BarsTable(number))
                 number_char = number_char + number * number_char_pos
@@ -1161,21 +1161,28 @@ L1:
                     number_char_pos = number_char_pos + 1
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
                     code = CStr(Val(code) + 16)
-                    number = ndxfiv(barCode128TableB, barCode128TableBLen, code)
+                    number = ndxfiv(barCode128TableC, barCode128TableCLen, code)
                     If number >= 0 Then
                         DrawCode(g, "bwbwbw", code128BarsTable(number))
                         number_char = number_char + number * number_char_pos
                     End If
                     bDone = True
                 End If
-                ' A non-digit in set C picks the next set, and stepping i back makes the same
-                ' character be processed again in that set.
+                ' A non-digit in set C draws CODE B or CODE A for the next set, and stepping i back
+                ' makes the same character be processed again in that set.
                 If Not bDone And Not IsNumber(code_128c) Then
                     code_set = GetCode128CodeSet(bcode, i)
+                    number = ndxfiv(barCode128TableC, barCode128TableCLen, "_100")
+                    If code_set = tCode128Type.code128A Then number = ndxfiv(barCode128TableC, barCode128TableCLen, "_101")
+                    DrawCode(g, "bwbwbw", code128BarsTable(number))
+                    number_char = number_char + number * number_char_pos
                     i = i - 1
                 End If
             ElseIf GetCode128CodeSet(bcode, i) = tCode128Type.code128C Then
                 code_set = tCode128Type.code128C
+                number = ndxfiv(table, barCode128TableBLen, "_99")
+                DrawCode(g, "bwbwbw", code128BarsTable(number))
+                number_char = number_char + number * number_char_pos
                 i = i - 1
             Else
                 number_mod = barCode128TableALen
@@ -1194,6 +1201,7 @@ L1:
                     End If
                     DrawCode(g, "bwbwbw", code128BarsTable(m))
                     number_char = number_char + m * number_char_pos
+                    number_char_pos = number_char_pos + 1
                     table = barCode128TableB
                     number_mod = barCode128TableBLen
                 End If
@@ -1208,6 +1216,7 @@ L1:
                     End If
                     DrawCode(g, "bwbwbw", code128BarsTable(m))
                     number_char = number_char + m * number_char_pos
+                    number_char_pos = number_char_pos + 1
                     table = barCode128TableA
                     number_mod = barCode128TableALen
                 End If
