@@ -542,7 +542,7 @@ Public Class Rbarcode1DWeb
         code11TableLen = 11
         codeBarTable = Split("0ünnnnnwwü1ünnnnwwnü2ünnnwnnwü3üwwnnnnnü4ünnwnnwnü5üwnnnnwnü6ünwnnnnwü7ünwnnwnnü8ünwwnnnnü9üwnnwnnnü-ünnnwwnnü$ünnwwnnnü:üwnnnwnwü/üwnwnnnwü.üwnwnwnnü+ünnwnwnwüAünnwwnwnüBünwnwnnwüCünnnwnwwüDünnnwwwn", "ü")
         codeBarTableLen = 20
-        code93Table = Split("0ü131112ü1ü111213ü2ü111312ü3ü111411ü4ü121113ü5ü121212ü6ü121311ü7ü111114ü8ü131211ü9ü141111üAü211113üBü211212üCü211311üDü221112üEü221211üFü231111üGü112113üHü112212üIü112311üJü122112üKü132111üLü111123üMü111222üNü111321üOü121122üPü131121üQü212112üRü212211üSü211122üTü211221üUü221121üVü222111üWü112122üXü112221üYü112121üZü123111ü-ü121131ü.ü311112ü ü311211ü$ü321111ü/ü112131ü+ü113121ü%ü211131ü_1ü121211ü_2ü312111ü_3ü311121ü_4ü122211", "ü")
+        code93Table = Split("0ü131112ü1ü111213ü2ü111312ü3ü111411ü4ü121113ü5ü121212ü6ü121311ü7ü111114ü8ü131211ü9ü141111üAü211113üBü211212üCü211311üDü221112üEü221211üFü231111üGü112113üHü112212üIü112311üJü122112üKü132111üLü111123üMü111222üNü111321üOü121122üPü131121üQü212112üRü212211üSü211122üTü211221üUü221121üVü222111üWü112122üXü112221üYü122121üZü123111ü-ü121131ü.ü311112ü ü311211ü$ü321111ü/ü112131ü+ü113121ü%ü211131ü_1ü121221ü_2ü312111ü_3ü311121ü_4ü122211", "ü")
         code93TableLen = 47
         upcaTableA = Split("0ü3211ü1ü2221ü2ü2122ü3ü1411ü4ü1132ü5ü1231ü6ü1114ü7ü1312ü8ü1213ü9ü3112", "ü")
         upcaTableALen = 10
@@ -869,9 +869,9 @@ L1:
         DrawCodeGuard(g, "bwb", "nnn", 0)
         rightMargin2 = pX
         If bSup2 Then
-            EncodeSup2(g, CStr(SubStr(bcode, 1, 3)))
+            EncodeSup2(g, CStr(SubStr(bcode, 1, 2)))
         ElseIf bSup5 Then
-            EncodeSup5(g, CStr(SubStr(bcode, 1, 6)))
+            EncodeSup5(g, CStr(SubStr(bcode, 1, 5)))
         End If
     End Sub
     Private Sub EncodeEAN13(ByVal g As Graphics)
@@ -1495,10 +1495,10 @@ L1:
             End If
         Next
         If bCheckChar Then
-            DrawCode(g, "bwbwbw", code11Table(check1 * 2 + 1))
+            DrawCode(g, "bwbwbw", code11Table(check1 * 2 + 1) & "n")
             barCodeFinal = bcode & code11Table(check1 * 2)
             If Len(bcode) > 10 Then ' checksums are mandatory beyond 10 digits...
-                DrawCode(g, "bwbwbw", code11Table(check2 * 2 + 1))
+                DrawCode(g, "bwbwbw", code11Table(check2 * 2 + 1) & "n")
                 barCodeFinal = barCodeFinal & code11Table(check2 * 2)
             End If
         End If

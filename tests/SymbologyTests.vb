@@ -10,7 +10,8 @@ Public Class SymbologyTests
     <InlineData(T.EAN13, "590123412345", BarcodeFormat.EAN_13, "5901234123457")>
     <InlineData(T.EAN8, "9638507", BarcodeFormat.EAN_8, "96385074")>
     <InlineData(T.UPCA, "03600029145", BarcodeFormat.UPC_A, "036000291452")>
-    <InlineData(T.CODE93EXT, "Code 93 ext!", BarcodeFormat.CODE_93, "Code 93 ext!")>
+    <InlineData(T.CODE93, "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ-. $/+%", BarcodeFormat.CODE_93, "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ-. $/+%")>
+    <InlineData(T.CODE93EXT, "Code 93 ext!" & vbCr, BarcodeFormat.CODE_93, "Code 93 ext!" & vbCr)>
     Public Sub ReadsBack(ByVal type As T, ByVal code As String, ByVal format As BarcodeFormat, ByVal expected As String)
         Assert.Equal(expected, Read(NewBar(type, code), format).Text)
     End Sub
@@ -48,6 +49,8 @@ Public Class SymbologyTests
     <InlineData(T.EAN13, "590123412345", "False", "True", "", "01234")>
     <InlineData(T.EAN13, "590123412345", "True", "False", "34", "34")>
     <InlineData(T.EAN13, "590123412345", "False", "True", "52495", "52495")>
+    <InlineData(T.UPCA, "03600029145", "True", "False", "", "36")>
+    <InlineData(T.UPCA, "03600029145", "False", "True", "", "36000")>
     Public Sub AddOnsReadBack(ByVal type As T, ByVal code As String, ByVal sup2 As String, ByVal sup5 As String, ByVal supplement As String, ByVal expected As String)
         Dim bar As Rbarcode1DWeb = NewBar(type, code)
         bar.BarUPCEANSupplement2 = sup2
@@ -66,6 +69,15 @@ Public Class SymbologyTests
         Dim bar As Rbarcode1DWeb = NewBar(type, code)
         bar.BarCheckCharacter = False
         Assert.Equal(expected, Widths(Picture(bar), 12))
+    End Sub
+
+    ' Code 11 by its published table, after a start of 1 1 2 2 1 and a narrow space; each character
+    ' is followed by a narrow space. "123-45" has C = 5; "12345678901" has C = 4 and K = 10, "-".
+    <Theory>
+    <InlineData("123-45", "112211" & "211121" & "121121" & "221111" & "112111" & "112121" & "212111" & "212111" & "11221")>
+    <InlineData("12345678901", "112121" & "112111" & "11221")>
+    Public Sub Code11DrawsItsChecks(ByVal code As String, ByVal ending As String)
+        Assert.EndsWith(ending, Widths(Picture(NewBar(T.CODE11, code)), 12))
     End Sub
 
     <Fact>
