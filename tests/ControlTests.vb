@@ -77,10 +77,11 @@ Public Class ControlTests
     Public Sub BarHeightAndTextSetWhatIsDrawnBelowTheCode()
         Dim bar As Rbarcode1DWeb = NewBar(Rbarcode1DWeb.tbarType.BAR39, "123456789012")
         ' Height derived from Hsize: 194 pixels wide × 0.45 gives 87-pixel bars from the top margin.
-        Assert.True(Dark(Picture(bar), 10, 96))
-        Assert.False(Dark(Picture(bar), 10, 97))
-        bar.BarHeight = 40
         Dim bmp As Bitmap = Picture(bar)
+        Assert.True(Dark(bmp, 10, 96))
+        Assert.False(Dark(bmp, 10, 97))
+        bar.BarHeight = 40
+        bmp = Picture(bar)
         Assert.True(Dark(bmp, 10, 49))
         Assert.False(Dark(bmp, 10, 50))
         Assert.Contains(Enumerable.Range(0, 200).Select(Function(x) Dark(bmp, x, 60)), Function(d) d)
