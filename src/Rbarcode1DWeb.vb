@@ -1070,7 +1070,8 @@ L1:
         Dim i As Integer
         Dim number As Integer = 0
         patt_value = 0
-        code128Type = tCode128Type.code128C
+        ' A local, so that BarCode128Set keeps the caller's set for later Code 128 renders.
+        Dim code128Type As tCode128Type = tCode128Type.code128C
         Dim m As Integer
         Dim code_128c As String
         Dim table() As String = barCode128TableA
@@ -1934,8 +1935,10 @@ L1:
 
         g.Clear(barbgcolor) 'draw background color...
 
-        ' Cleared so that encoders which set no display string fall back to Code below.
+        ' Cleared so that encoders which set no display string fall back to Code below, and the
+        ' supplement text comes from this paint's Code or BarSupplement.
         barCodeFinal = ""
+        sFoundSup = ""
         ' Must run before any encoder, because narrowBar, wideBar and barHeightX are set there.
         Me.setWidths()
 
