@@ -631,6 +631,7 @@ Public Class Rbarcode1DWeb
                 pt1 = New System.Drawing.PointF(pX + counter, bar_H)
                 pt2 = New System.Drawing.PointF(pX + counter, bar_H + barHeightX - 1 + iCurExtraHeight)
                 g.DrawLine(pen1, pt1, pt2)
+                pen1.Dispose()
             Next
         End If
         pX = pX + bsize
@@ -656,9 +657,9 @@ Public Class Rbarcode1DWeb
         If fformat = "PNG" Then bmp.Save(filename, System.Drawing.Imaging.ImageFormat.Png)
 
         bIsForFile = False
+L0:
         g.Dispose()
         bmp.Dispose()
-L0:
         Exit Function
 L1:
         saveToFile = Err.Number
@@ -2124,9 +2125,9 @@ L1:
         ' older copy of it was just purged.
         DeleteOldImages()
         If sTmpImg = "" Then
-            ' The file name comes from Rnd, seeded by Randomize in InitializeComponents. The
+            ' A new GUID, so that no two controls or requests write the same file. The
             ' "seltania" prefix and ".gif" suffix are what DeleteOldImages matches.
-            sImageFile = "seltania" & Math.Round(Rnd() * 100000) & ".gif"
+            sImageFile = "seltania" & Guid.NewGuid().ToString("N") & ".gif"
         End If
         sTmpImg = sImageFile
         If sImageDir <> "" Then
