@@ -626,13 +626,13 @@ Public Class Rbarcode1DWeb
         If is_a_bar Then
             Dim counter As Integer
 
+            pen1 = New Pen(barfgcolor, 1.0!)
             For counter = 0 To bsize - 1
-                pen1 = New Pen(barfgcolor, 1.0!)
                 pt1 = New System.Drawing.PointF(pX + counter, bar_H)
                 pt2 = New System.Drawing.PointF(pX + counter, bar_H + barHeightX - 1 + iCurExtraHeight)
                 g.DrawLine(pen1, pt1, pt2)
-                pen1.Dispose()
             Next
+            pen1.Dispose()
         End If
         pX = pX + bsize
     End Sub
@@ -1182,7 +1182,7 @@ L1:
                 End If
             ElseIf GetCode128CodeSet(bcode, i) = tCode128Type.code128C Then
                 code_set = tCode128Type.code128C
-                number = ndxfiv(table, barCode128TableBLen, "_99")
+                number = ndxfiv(barCode128TableB, barCode128TableBLen, "_99")
                 DrawCode(g, "bwbwbw", code128BarsTable(number))
                 number_char = number_char + number * number_char_pos
                 i = i - 1
