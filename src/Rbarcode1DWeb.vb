@@ -688,16 +688,16 @@ L1:
         For i = 1 To Len(text)
             code = CStr(SubStr(text, i - 1, 1))
             If code = "0" Then
-                tall1 = New Pen(barfgcolor, 1.0!)
-                tall2 = New System.Drawing.PointF(pX, upperY + (xTall - xShort))
-                tall3 = New System.Drawing.PointF(pX + narrowBar - 1, upperY + xTall - 1)
-                g.DrawLine(tall1, tall2, tall3)
-            End If
-            If code = "1" Then
                 tshort1 = New Pen(barfgcolor, 1.0!)
-                tshort2 = New System.Drawing.PointF(pX, upperY)
+                tshort2 = New System.Drawing.PointF(pX, upperY + (xTall - xShort))
                 tshort3 = New System.Drawing.PointF(pX + narrowBar - 1, upperY + xTall - 1)
                 g.DrawLine(tshort1, tshort2, tshort3)
+            End If
+            If code = "1" Then
+                tall1 = New Pen(barfgcolor, 1.0!)
+                tall2 = New System.Drawing.PointF(pX, upperY)
+                tall3 = New System.Drawing.PointF(pX + narrowBar - 1, upperY + xTall - 1)
+                g.DrawLine(tall1, tall2, tall3)
             End If
             pX = pX + narrowBar
             pX = pX + wideBar
