@@ -793,7 +793,7 @@ L1:
     ''' All five elements of each digit are bars, and each is followed by a wide space. Fixed start
     ''' and stop patterns frame the symbol.
     ''' </summary>
-    Private Sub EncodeITF25(ByVal g As Graphics)
+    Private Sub EncodeInd25(ByVal g As Graphics)
         Dim code As String
         Dim number As Integer
         Dim str As String
@@ -1964,7 +1964,7 @@ L1:
         If BarType = tbarType.CODE128 Then EncodeCode128(g)
         If BarType = tbarType.EAN128 Then EncodeCode128Smart(g)
         If BarType = tbarType.CODE93EXT Then EncodeCode93Ext(g)
-        If BarType = tbarType.IND25 Then EncodeITF25(g)
+        If BarType = tbarType.IND25 Then EncodeInd25(g)
         If BarType = tbarType.MAT25 Then EncodeMat25(g)
         If BarType = tbarType.POSTNET Then EncodePostnetCode(g)
         If rightMargin2 = 0 Then rightMargin2 = pX
