@@ -487,10 +487,10 @@ Public Class Rbarcode1DWeb
     ''' <summary>
     ''' Returns the index of the first control character (below space) at or after i, or 9999 when
     ''' there is none. 9999 works as "past the end", so it can be compared with
-    ''' CalculateCode128Code's result. When neither function finds anything, both return 9999 and
+    ''' FindLowercase's result. When neither function finds anything, both return 9999 and
     ''' "less than" is false.
     ''' </summary>
-    Private Function FindChar(ByVal m As String, ByVal i As Integer) As Integer
+    Private Function FindControlChar(ByVal m As String, ByVal i As Integer) As Integer
         Dim n As Integer
         For n = i To Len(m) - 1
             If SubStr(m, n, 1) < " " Then
@@ -1008,7 +1008,7 @@ L1:
         ' The stop pattern has seven elements and ends in a 2-module bar.
         DrawCode(g, "bwbwbwb", "2331112") 'termination bar
     End Sub
-    Private Function CalculateCode128Code(ByVal text As String, ByVal startPos As Integer) As Integer
+    Private Function FindLowercase(ByVal text As String, ByVal startPos As Integer) As Integer
         Dim i As Integer
         For i = startPos To Len(text) - 1
             If SubStr(text, i, 1) >= "a" And SubStr(text, i, 1) <= "z" Then
@@ -1027,7 +1027,7 @@ L1:
         If Len(text) >= startPos + 4 AndAlso (IsNumber(CStr(SubStr(text, startPos, 1))) And IsNumber(CStr(SubStr(text, startPos + 1, 1))) And _
                 IsNumber(CStr(SubStr(text, startPos + 2, 1))) And IsNumber(CStr(SubStr(text, startPos + 3, 1)))) Then
             smartCode128 = tCode128Type.code128C
-        ElseIf FindChar(text, startPos) < CalculateCode128Code(text, startPos) Then
+        ElseIf FindControlChar(text, startPos) < FindLowercase(text, startPos) Then
             smartCode128 = tCode128Type.code128A
         Else
             smartCode128 = tCode128Type.code128B
@@ -1150,7 +1150,7 @@ L1:
                 ' B value, the digit plus 16.
                 If Not bDone And IsNumber(code_128c) Then
                     code_set = tCode128Type.code128B
-                    If i < Len(bcode) - 1 AndAlso FindChar(bcode, i + 1) < CalculateCode128Code(bcode, i + 1) Then
+                    If i < Len(bcode) - 1 AndAlso FindControlChar(bcode, i + 1) < FindLowercase(bcode, i + 1) Then
                         code_set = tCode128Type.code128A
                     End If
 
@@ -1195,7 +1195,7 @@ L1:
                 ' control character still comes first; otherwise the code switches fully to B.
                 If code_set = tCode128Type.code128A And number = -1 AndAlso ndxfiv(barCode128TableB, barCode128TableBLen, code) >= 0 Then
                     m = 0
-                    If FindChar(bcode, i) < CalculateCode128Code(bcode, i) Then
+                    If FindControlChar(bcode, i) < FindLowercase(bcode, i) Then
                         m = ndxfiv(table, number_mod, "_98") 'ShiftB
                     Else
                         m = ndxfiv(table, number_mod, "_100") 'StartB
@@ -1210,7 +1210,7 @@ L1:
                 number = ndxfiv(table, number_mod, code)
                 If code_set = tCode128Type.code128B And number = -1 AndAlso ndxfiv(barCode128TableA, barCode128TableALen, code) >= 0 Then
                     m = 0
-                    If FindChar(bcode, i) > CalculateCode128Code(bcode, i) Then
+                    If FindControlChar(bcode, i) > FindLowercase(bcode, i) Then
                         m = ndxfiv(table, number_mod, "_98") 'ShiftA
                     Else
                         m = ndxfiv(table, number_mod, "_101") 'StartA
