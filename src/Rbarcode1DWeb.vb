@@ -33,7 +33,7 @@ Public Class Rbarcode1DWeb
     Private barbgcolor As Color = Color.White
     Private textColor As Color = Color.Black
     Private textFont As Font = New Font(New FontFamily("Arial"), 8.0!)
-    Private wBarTextOnTop As Boolean
+    Private bTextOnTop As Boolean
     Private bShowText As Boolean
     Private bType As tbarType
     ''' <summary>
@@ -58,7 +58,7 @@ Public Class Rbarcode1DWeb
     ''' </summary>
     Private iCurExtraHeight As Integer
     Private xGuardBarHeight As Integer
-    Private bGtw_UPCASystem As String
+    Private sUPCESystem As String
     Private sCODABARStart As String
     Private sCODABARStop As String
     Private bSup2 As Boolean
@@ -359,10 +359,10 @@ Public Class Rbarcode1DWeb
     ''' </summary>
     <Category("Format"), Description("UPC System")> Public Property BarUPCESytem() As tUPCESystem
         Get
-            Return CType(CInt(bGtw_UPCASystem), tUPCESystem)
+            Return CType(CInt(sUPCESystem), tUPCESystem)
         End Get
         Set(ByVal Value As tUPCESystem)
-            bGtw_UPCASystem = CStr(CInt(Value))
+            sUPCESystem = CStr(CInt(Value))
         End Set
     End Property
     ''' <summary>
@@ -378,10 +378,10 @@ Public Class Rbarcode1DWeb
     End Property
     <Category("Appearance"), Description("Paint value on the top of the barcode?")> Public Property BarTextOnTop() As Boolean
         Get
-            Return wBarTextOnTop
+            Return bTextOnTop
         End Get
         Set(ByVal Value As Boolean)
-            wBarTextOnTop = Value
+            bTextOnTop = Value
         End Set
     End Property
     <Category("Appearance"), Description("Paint value as text?")> Public Property BarDrawText() As Boolean
@@ -592,7 +592,7 @@ Public Class Rbarcode1DWeb
         xPostnetTall = 20
         xPostnetShort = 10
         bDrawGuardBars = True
-        bGtw_UPCASystem = "1"
+        sUPCESystem = "1"
         sCODABARStart = "A"
         sCODABARStop = "B"
         bSup2 = False
@@ -1317,7 +1317,7 @@ L1:
         ' In the parity strings, "E" selects eanSupTableB and "O" table A. BarUPCESytem 1, the
         ' default, switches to the system-1 table.
         Dim upcEParityStr As String = upceSystem0Table(checkDigit)
-        If CDbl(bGtw_UPCASystem) = 1 Then upcEParityStr = upceSystem1Table(checkDigit)
+        If CDbl(sUPCESystem) = 1 Then upcEParityStr = upceSystem1Table(checkDigit)
 
         For i = 0 To Len(upceCode) - 1
             code = "" & SubStr(upceCode, i, 1)
@@ -2101,7 +2101,7 @@ L1:
             ' is clamped to the left margin when the text is wider than the bars.
             myX3 = CInt((ldif - g.MeasureString(barCodeFinal, textFont).Width) / 2)
             If myX3 < 0 Then myX3 = 0
-            If Not wBarTextOnTop Then
+            If Not bTextOnTop Then
                 pt1 = New System.Drawing.PointF(leftMargin + myX3, barHeightX + topMargin + 4)
                 g.DrawString(barCodeFinal, textFont, drawBrush, pt1)
             Else
