@@ -1975,10 +1975,9 @@ L1:
         pY = barHeightX + topMargin
 
         r = Rnd()
-        Dim iCBWidth As Long
-        Dim iHeightBoldText As Long
+        Dim iCharWidth As Long
+        Dim iTextHeight As Long
         Dim myX As Integer
-        Dim iThis As String
         Dim myX3 As Integer
         If bIsForFile Or r > 0.5 Then
             Dim myfont As New Font(New System.Drawing.FontFamily("Arial"), 10)
@@ -1987,20 +1986,19 @@ L1:
             g.DrawString("Demo", myfont, New SolidBrush(Color.Red), pt1)
         End If
         If bShowText Then
-            iHeightBoldText = CLng(g.MeasureString("X", textFont).Height)
+            iTextHeight = CLng(g.MeasureString("X", textFont).Height)
             On Error Resume Next
-            iThis = "X"
-            iCBWidth = CLng(g.MeasureString(iThis, textFont).Width)
+            iCharWidth = CLng(g.MeasureString("X", textFont).Width)
             On Error GoTo 0
             ' Fallback when measuring fails, since that error is ignored above. It keeps the
             ' per-character width used for centring from being 0.
-            If iCBWidth = 0 Then iCBWidth = iHeightBoldText
+            If iCharWidth = 0 Then iCharWidth = iTextHeight
             If bSup2 Or bSup5 Then
                 If BarType = tbarType.EAN8 Or BarType = tbarType.UPCA Or BarType = tbarType.UPCE Or BarType = tbarType.EAN13 Then
                     ' Centres sFoundSup over the supplement bars: (supplement width minus
                     ' characters × character width) / 2. It is clamped at 0, so text wider than
                     ' the bars starts at the left edge.
-                    myX = CInt((xSupRight - xSupLeft - Len(sFoundSup) * iCBWidth) / 2)
+                    myX = CInt((xSupRight - xSupLeft - Len(sFoundSup) * iCharWidth) / 2)
                     If myX < 0 Then myX = 0
                     pt1 = New System.Drawing.PointF(xSupLeft + myX, topMargin + ySupTop - 2)
                     g.DrawString(sFoundSup, textFont, drawBrush, pt1)
@@ -2009,22 +2007,22 @@ L1:
             If BarType = tbarType.POSTNET Then
                 ' Postnet text goes below the tall bars rather than barHeightX, because Postnet
                 ' bar height comes from BarPostnetHeightTallBar.
-                myX3 = CInt((rightMargin2 - leftMargin - Len(barCodeFinal) * iCBWidth) / 2)
+                myX3 = CInt((rightMargin2 - leftMargin - Len(barCodeFinal) * iCharWidth) / 2)
                 If myX3 < 0 Then myX3 = 0
-                pt1 = New System.Drawing.PointF(leftMargin + myX3, xPostnetTall + iHeightBoldText + 1 + topMargin)
+                pt1 = New System.Drawing.PointF(leftMargin + myX3, xPostnetTall + iTextHeight + 1 + topMargin)
                 g.DrawString(barCodeFinal, textFont, drawBrush, pt1)
-                pY = CInt(BarHeight + iHeightBoldText + 1 + topMargin)
+                pY = CInt(BarHeight + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
 
             Dim guardBarWidth As Single
 
-            If BarType = tbarType.EAN13 And bDrawGuardBars And Len(barCodeFinal) * iCBWidth >= 13 Then
+            If BarType = tbarType.EAN13 And bDrawGuardBars And Len(barCodeFinal) * iCharWidth >= 13 Then
                 myX = 0
                 ' The first digit goes outside the left guard. Digits 2 to 7 are centred between
                 ' the left and centre guards, and digits 8 to 13 between the centre and right
                 ' guards.
-                pt1 = New System.Drawing.PointF(leftMargin - iCBWidth - 2, barHeightX + 4 + topMargin)
+                pt1 = New System.Drawing.PointF(leftMargin - iCharWidth - 2, barHeightX + 4 + topMargin)
                 g.DrawString(CStr(SubStr(barCodeFinal, 0, 1)), textFont, drawBrush, pt1)
                 guardBarWidth = xGuardBarRight - xGuardBarLeft
                 myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 1, 6)), textFont).Width) / 2)
@@ -2036,7 +2034,7 @@ L1:
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(yGuardBarLeft + myX, barHeightX + 4 + topMargin)
                 g.DrawString(CStr(SubStr(barCodeFinal, 7, 6)), textFont, drawBrush, pt1)
-                pY = CInt(barHeightX + iHeightBoldText + 1 + topMargin)
+                pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
 
@@ -2044,7 +2042,7 @@ L1:
                 myX = 0
                 ' For UPC-A the first digit goes left of the symbol and digits 2 to 6 and 7 to 11
                 ' go between the guards. The last digit goes right of rightMargin2.
-                pt1 = New System.Drawing.PointF(leftMargin - iCBWidth, barHeightX + 4 + topMargin)
+                pt1 = New System.Drawing.PointF(leftMargin - iCharWidth, barHeightX + 4 + topMargin)
                 g.DrawString(CStr(SubStr(barCodeFinal, 0, 1)), textFont, drawBrush, pt1)
                 guardBarWidth = xGuardBarRight - xGuardBarLeft
                 myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 1, 5)), textFont).Width) / 2)
@@ -2059,7 +2057,7 @@ L1:
                 g.DrawString(CStr(SubStr(barCodeFinal, 6, 5)), textFont, drawBrush, pt1)
                 pt1 = New System.Drawing.PointF(rightMargin2 + 3, barHeightX + 4 + topMargin)
                 g.DrawString(CStr(SubStr(barCodeFinal, 11, 2)), textFont, drawBrush, pt1)
-                pY = CInt(barHeightX + iHeightBoldText + 1 + topMargin)
+                pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
 
@@ -2076,7 +2074,7 @@ L1:
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(yGuardBarLeft + myX, barHeightX + 4 + topMargin)
                 g.DrawString(CStr(SubStr(bcode, 4, 4)), textFont, drawBrush, pt1)
-                pY = CInt(barHeightX + iHeightBoldText + 1 + topMargin)
+                pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
 
@@ -2084,14 +2082,14 @@ L1:
                 myX = 0
                 ' UPC-E prints the first digit of Code on the left and the six compressed digits
                 ' centred across the whole symbol.
-                pt1 = New System.Drawing.PointF(leftMargin - iCBWidth - 2, barHeightX + 4 + topMargin)
+                pt1 = New System.Drawing.PointF(leftMargin - iCharWidth - 2, barHeightX + 4 + topMargin)
                 g.DrawString(CStr(SubStr(bcode, 0, 1)), textFont, drawBrush, pt1)
                 guardBarWidth = yGuardBarRight - xGuardBarLeft
                 myX = CInt((guardBarWidth - g.MeasureString(barCodeFinal, textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(xGuardBarLeft + myX, barHeightX + 4 + topMargin)
                 g.DrawString(barCodeFinal, textFont, drawBrush, pt1)
-                pY = CInt(barHeightX + iHeightBoldText + 1 + topMargin)
+                pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
 
@@ -2110,7 +2108,7 @@ L1:
                 pt1 = New System.Drawing.PointF(leftMargin + myX3, 4)
                 g.DrawString(barCodeFinal, textFont, drawBrush, pt1)
             End If
-            pY = CInt(barHeightX + iHeightBoldText + 1 + topMargin)
+            pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
         End If
     End Sub
     ''' <summary>
