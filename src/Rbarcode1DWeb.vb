@@ -880,7 +880,7 @@ L1:
         Dim i As Integer
         Dim table() As String
         Dim m As Integer = 0
-        Dim tempo As String
+        Dim parity As String
         If Len(bcode) = 12 And bCheckChar Then
             bcode = bcode & checkFor25(bcode)
         End If
@@ -891,7 +891,7 @@ L1:
         ' The first digit is not drawn. It selects which of the digits at indexes 2 to 6 use table
         ' B, while index 1 always uses table A. Example: first digit 0 gives "AAAAA", the same
         ' bars as UPC-A.
-        tempo = eanTableParity(CInt(Val(SubStr(bcode, 0, 1))))
+        parity = eanTableParity(CInt(Val(SubStr(bcode, 0, 1))))
         m = CInt(ndxf(eanTableA, eanTableALen, "" + SubStr(bcode, 1, 1)))
         DrawCode(g, "wbwb", eanTableA(m * 2 + 1))
         For i = 2 To 11
@@ -899,7 +899,7 @@ L1:
             m = -1
             If i <= 6 Then
                 table = eanTableA
-                If SubStr(tempo, i - 2, 1) = "B" Then table = eanTableB
+                If SubStr(parity, i - 2, 1) = "B" Then table = eanTableB
                 ' eanTableBLen serves both tables because A and B each hold 10 pairs.
                 m = CInt(ndxf(table, eanTableBLen, code))
                 DrawCode(g, "wbwb", table(m * 2 + 1))
