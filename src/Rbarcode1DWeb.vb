@@ -74,8 +74,8 @@ Public Class Rbarcode1DWeb
 
     ''' <summary>
     ''' Filled in InitializeComponents by splitting on "ü". Most are key/pattern pairs searched with
-    ''' ndxf. code128BarsTable, barCode128Table*, the parity tables and the two extension tables are
-    ''' plain lists indexed by value or character code.
+    ''' FindKey. code128BarsTable, barCode128Table*, the parity tables and the two extension tables
+    ''' are plain lists indexed by value or character code.
     ''' </summary>
     Private bar25Table() As String
     Private msiTable() As String
@@ -103,7 +103,7 @@ Public Class Rbarcode1DWeb
     Private sup5ParityTable() As String
 
     ''' <summary>
-    ''' Each length is the number of entries ndxf or ndxfiv scans, counted in pairs for the
+    ''' Each length is the number of entries FindKey or FindItem scans, counted in pairs for the
     ''' key/pattern tables.
     ''' </summary>
     Private bar39TableLen As Integer
@@ -463,7 +463,7 @@ Public Class Rbarcode1DWeb
     ''' index, or -1 when ch is not a key. The digit tables list "0" to "9" in order, so for a digit
     ''' the index equals its value, and the checksum code relies on that.
     ''' </summary>
-    Private Function ndxf(ByVal e() As String, ByVal size As Integer, ByVal ch As String) As Object
+    Private Function FindKey(ByVal e() As String, ByVal size As Integer, ByVal ch As String) As Object
         Dim i As Integer
         For i = 0 To size - 1
             If e(i * 2) = ch Then
@@ -475,7 +475,7 @@ Public Class Rbarcode1DWeb
     ''' <summary>
     ''' Searches a plain list and returns the array index of ch, or -1 when it is absent.
     ''' </summary>
-    Private Function ndxfiv(ByVal e() As String, ByVal size As Integer, ByVal ch As String) As Integer
+    Private Function FindItem(ByVal e() As String, ByVal size As Integer, ByVal ch As String) As Integer
         Dim i As Integer
         For i = 0 To size - 1
             If e(i) = ch Then
@@ -720,14 +720,14 @@ L1:
         For i = Len(bcode) - 1 To 0 Step -1
             code = "" & SubStr(bcode, i, 1)
             ' The pair index is the digit value, because postnetTable lists "0" to "9" in order.
-            ctotal = ctotal + ndxf(postnetTable, postnetTableLen, code)
+            ctotal = ctotal + FindKey(postnetTable, postnetTableLen, code)
         Next
         checkint = ctotal Mod 10
         If checkint <> 0 Then checkint = 10 - checkint
         If bCheckChar Then str = str & CStr(checkint)
         For i = 0 To Len(str) - 1
             code = "" & SubStr(str, i, 1)
-            barCode = CInt(ndxf(postnetTable, postnetTableLen, code))
+            barCode = CInt(FindKey(postnetTable, postnetTableLen, code))
             EncodePostnet(g, postnetTable(barCode * 2 + 1), pY)
         Next
         EncodePostnet(g, "1", pY)
@@ -760,9 +760,9 @@ L1:
         For i = Len(str) - 1 To 0 Step -1
             code = "" & SubStr(str, i, 1)
             If doOdd Then
-                even = even + ndxf(bar25Table, bar25TableLen, code)
+                even = even + FindKey(bar25Table, bar25TableLen, code)
             Else
-                odd = odd + ndxf(bar25Table, bar25TableLen, code)
+                odd = odd + FindKey(bar25Table, bar25TableLen, code)
             End If
             doOdd = Not doOdd
         Next
@@ -777,8 +777,8 @@ L1:
         For i = 0 To Len(str) - 1 Step 2 ' draw pairs of bars
             code = "" & SubStr(str, i, 1)
             code2 = "" & SubStr(str, i + 1, 1)
-            m = CInt(ndxf(bar25Table, bar25TableLen, code))
-            n = CInt(ndxf(bar25Table, bar25TableLen, code2))
+            m = CInt(FindKey(bar25Table, bar25TableLen, code))
+            n = CInt(FindKey(bar25Table, bar25TableLen, code2))
 
             For a = 0 To 4
                 DrawCode(g, "b", "" & SubStr(bar25Table(m * 2 + 1), a, 1))
@@ -808,11 +808,11 @@ L1:
         For i = Len(str) - 1 To 0 Step -1
             code = "" & SubStr(str, i, 1)
             If doOdd Then
-                ' ndxf gives 0 to 9 for a digit, and Asc of that number's text minus 48 gives the
+                ' FindKey gives 0 to 9 for a digit, and Asc of that number's text minus 48 gives the
                 ' same value back.
-                evens = evens + Asc(ndxf(bar25Table, bar25TableLen, code)) - 48
+                evens = evens + Asc(FindKey(bar25Table, bar25TableLen, code)) - 48
             Else
-                odds = odds + Asc(ndxf(bar25Table, bar25TableLen, code)) - 48
+                odds = odds + Asc(FindKey(bar25Table, bar25TableLen, code)) - 48
             End If
             doOdd = Not doOdd
         Next
@@ -823,7 +823,7 @@ L1:
 
         For i = 0 To Len(str) - 1
             code = "" & SubStr(str, i, 1)
-            m = CInt(ndxf(bar25Table, bar25TableLen, code))
+            m = CInt(FindKey(bar25Table, bar25TableLen, code))
             If m >= 0 Then
                 For a = 0 To Len(bar25Table(m * 2 + 1)) - 1
                     DrawCode(g, "b", "" & SubStr(bar25Table(m * 2 + 1), a, 1))
@@ -852,10 +852,10 @@ L1:
             code = "" & SubStr(bcode, i, 1)
             m = -1
             If i <= 5 Then
-                m = CInt(ndxf(upcaTableA, upcaTableALen, code))
+                m = CInt(FindKey(upcaTableA, upcaTableALen, code))
                 DrawCode(g, "wbwb", upcaTableA(m * 2 + 1))
             Else
-                m = CInt(ndxf(upcaTableC, upcaTableCLen, code))
+                m = CInt(FindKey(upcaTableC, upcaTableCLen, code))
                 DrawCode(g, "bwbw", upcaTableC(m * 2 + 1))
             End If
             ' The centre guard follows the sixth digit, and the x positions saved around it bound
@@ -892,7 +892,7 @@ L1:
         ' B, while index 1 always uses table A. Example: first digit 0 gives "AAAAA", the same
         ' bars as UPC-A.
         parity = eanTableParity(CInt(Val(SubStr(bcode, 0, 1))))
-        m = CInt(ndxf(eanTableA, eanTableALen, "" + SubStr(bcode, 1, 1)))
+        m = CInt(FindKey(eanTableA, eanTableALen, "" + SubStr(bcode, 1, 1)))
         DrawCode(g, "wbwb", eanTableA(m * 2 + 1))
         For i = 2 To 11
             code = "" & SubStr(bcode, i, 1)
@@ -901,10 +901,10 @@ L1:
                 table = eanTableA
                 If SubStr(parity, i - 2, 1) = "B" Then table = eanTableB
                 ' eanTableBLen serves both tables because A and B each hold 10 pairs.
-                m = CInt(ndxf(table, eanTableBLen, code))
+                m = CInt(FindKey(table, eanTableBLen, code))
                 DrawCode(g, "wbwb", table(m * 2 + 1))
             Else
-                m = CInt(ndxf(eanTableC, eanTableCLen, code))
+                m = CInt(FindKey(eanTableC, eanTableCLen, code))
                 DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
             End If
             If i = 6 Then
@@ -913,7 +913,7 @@ L1:
                 yGuardBarLeft = pX
             End If
         Next
-        m = CInt(ndxf(eanTableC, eanTableCLen, "" + SubStr(bcode, 12, 1)))
+        m = CInt(FindKey(eanTableC, eanTableCLen, "" + SubStr(bcode, 12, 1)))
         DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
         yGuardBarRight = pX
         DrawCodeGuard(g, "bwb", "nnn", 0)
@@ -978,13 +978,13 @@ L1:
                     ' An odd last digit gets a Code B symbol (value 100), then the digit in set B.
                     ' A digit's B value is the digit plus 16, and table C maps "NN" to index NN,
                     ' so the lookup below returns the B value. Example "5" becomes "21", index 21.
-                    number = ndxfiv(barCode128TableC, barCode128TableCLen, "_100")
+                    number = FindItem(barCode128TableC, barCode128TableCLen, "_100")
                     number_char = number_char + number * number_char_pos
                     number_char_pos = number_char_pos + 1
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
                     code_128c = "" & (Val(code_128c) + 16)
                 End If
-                number = ndxfiv(barCode128TableC, barCode128TableCLen, code_128c)
+                number = FindItem(barCode128TableC, barCode128TableCLen, code_128c)
 
                 If number >= 0 Then
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
@@ -993,7 +993,7 @@ L1:
             Else
                 number_mod = barCode128TableALen
                 If code128Type = tCode128Type.code128B Then number_mod = barCode128TableBLen
-                number = ndxfiv(table, number_mod, code)
+                number = FindItem(table, number_mod, code)
                 If number >= 0 Then
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
                     number_char = number_char + number * number_char_pos
@@ -1117,7 +1117,7 @@ L1:
             ' "_102" is drawn once, right after the start symbol, and takes position 1; data
             ' positions start at 2.
             If i = 0 And number_char_pos = 1 Then
-                number = ndxfiv(barCode128TableC, barCode128TableCLen, "_102")
+                number = FindItem(barCode128TableC, barCode128TableCLen, "_102")
                 DrawCode(g, "bwbwbw", code128BarsTable(number))
                 number_char = number_char + number * number_char_pos
                 number_char_pos = number_char_pos + 1
@@ -1128,7 +1128,7 @@ L1:
                 code_128c = "" & code
                 If i < Len(bcode) - 1 AndAlso (IsNumber(code_128c) And IsNumber(CStr(SubStr(bcode, i + 1, 1)))) Then
                     code_128c = code_128c & SubStr(bcode, i + 1, 1)
-                    number = ndxfiv(barCode128TableC, barCode128TableCLen, code_128c)
+                    number = FindItem(barCode128TableC, barCode128TableCLen, code_128c)
                     If number >= 0 Then
                         DrawCode(g, "bwbwbw", code128BarsTable(number))
                         number_char = number_char + number * number_char_pos
@@ -1138,7 +1138,7 @@ L1:
                 End If
 
                 If Not bDone And Not IsNumber(code_128c) Then
-                    number = ndxfiv(barCode128TableC, barCode128TableCLen, code)
+                    number = FindItem(barCode128TableC, barCode128TableCLen, code)
                     If number >= 0 Then
                         DrawCode(g, "bwbwbw", code128BarsTable(number))
                         number_char = number_char + number * number_char_pos
@@ -1154,16 +1154,16 @@ L1:
                         code_set = tCode128Type.code128A
                     End If
 
-                    number = ndxfiv(barCode128TableC, barCode128TableCLen, "_100")
+                    number = FindItem(barCode128TableC, barCode128TableCLen, "_100")
                     If code_set = tCode128Type.code128A Then
-                        number = ndxfiv(barCode128TableC, barCode128TableCLen, "_101")
+                        number = FindItem(barCode128TableC, barCode128TableCLen, "_101")
                     End If
 
                     number_char = number_char + number * number_char_pos
                     number_char_pos = number_char_pos + 1
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
                     code = CStr(Val(code) + 16)
-                    number = ndxfiv(barCode128TableC, barCode128TableCLen, code)
+                    number = FindItem(barCode128TableC, barCode128TableCLen, code)
                     If number >= 0 Then
                         DrawCode(g, "bwbwbw", code128BarsTable(number))
                         number_char = number_char + number * number_char_pos
@@ -1174,15 +1174,15 @@ L1:
                 ' makes the same character be processed again in that set.
                 If Not bDone And Not IsNumber(code_128c) Then
                     code_set = GetCode128CodeSet(bcode, i)
-                    number = ndxfiv(barCode128TableC, barCode128TableCLen, "_100")
-                    If code_set = tCode128Type.code128A Then number = ndxfiv(barCode128TableC, barCode128TableCLen, "_101")
+                    number = FindItem(barCode128TableC, barCode128TableCLen, "_100")
+                    If code_set = tCode128Type.code128A Then number = FindItem(barCode128TableC, barCode128TableCLen, "_101")
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
                     number_char = number_char + number * number_char_pos
                     i = i - 1
                 End If
             ElseIf GetCode128CodeSet(bcode, i) = tCode128Type.code128C Then
                 code_set = tCode128Type.code128C
-                number = ndxfiv(barCode128TableB, barCode128TableBLen, "_99")
+                number = FindItem(barCode128TableB, barCode128TableBLen, "_99")
                 DrawCode(g, "bwbwbw", code128BarsTable(number))
                 number_char = number_char + number * number_char_pos
                 i = i - 1
@@ -1190,15 +1190,15 @@ L1:
                 number_mod = barCode128TableALen
                 If code_set = tCode128Type.code128B Then number_mod = barCode128TableBLen
                 If code_set = tCode128Type.code128C Then number_mod = barCode128TableCLen
-                number = ndxfiv(table, number_mod, code)
+                number = FindItem(table, number_mod, code)
                 ' A character missing from set A but present in B gets a single shift while a
                 ' control character still comes first; otherwise the code switches fully to B.
-                If code_set = tCode128Type.code128A And number = -1 AndAlso ndxfiv(barCode128TableB, barCode128TableBLen, code) >= 0 Then
+                If code_set = tCode128Type.code128A And number = -1 AndAlso FindItem(barCode128TableB, barCode128TableBLen, code) >= 0 Then
                     m = 0
                     If FindControlChar(bcode, i) < FindLowercase(bcode, i) Then
-                        m = ndxfiv(table, number_mod, "_98") 'ShiftB
+                        m = FindItem(table, number_mod, "_98") 'ShiftB
                     Else
-                        m = ndxfiv(table, number_mod, "_100") 'StartB
+                        m = FindItem(table, number_mod, "_100") 'StartB
                         code_set = tCode128Type.code128B
                     End If
                     DrawCode(g, "bwbwbw", code128BarsTable(m))
@@ -1207,13 +1207,13 @@ L1:
                     table = barCode128TableB
                     number_mod = barCode128TableBLen
                 End If
-                number = ndxfiv(table, number_mod, code)
-                If code_set = tCode128Type.code128B And number = -1 AndAlso ndxfiv(barCode128TableA, barCode128TableALen, code) >= 0 Then
+                number = FindItem(table, number_mod, code)
+                If code_set = tCode128Type.code128B And number = -1 AndAlso FindItem(barCode128TableA, barCode128TableALen, code) >= 0 Then
                     m = 0
                     If FindControlChar(bcode, i) > FindLowercase(bcode, i) Then
-                        m = ndxfiv(table, number_mod, "_98") 'ShiftA
+                        m = FindItem(table, number_mod, "_98") 'ShiftA
                     Else
-                        m = ndxfiv(table, number_mod, "_101") 'StartA
+                        m = FindItem(table, number_mod, "_101") 'StartA
                         code_set = tCode128Type.code128A
                     End If
                     DrawCode(g, "bwbwbw", code128BarsTable(m))
@@ -1222,7 +1222,7 @@ L1:
                     table = barCode128TableA
                     number_mod = barCode128TableALen
                 End If
-                number = ndxfiv(table, number_mod, code)
+                number = FindItem(table, number_mod, code)
                 If number >= 0 Then
                     DrawCode(g, "bwbwbw", code128BarsTable(number))
                     number_char = number_char + number * number_char_pos
@@ -1252,10 +1252,10 @@ L1:
             ' Four left digits from table A and four right digits from table C, with no parity
             ' digit.
             If i <= 3 Then
-                m = CInt(ndxf(eanTableA, eanTableALen, code))
+                m = CInt(FindKey(eanTableA, eanTableALen, code))
                 DrawCode(g, "wbwb", eanTableA(m * 2 + 1))
             Else
-                m = CInt(ndxf(eanTableC, eanTableCLen, code))
+                m = CInt(FindKey(eanTableC, eanTableCLen, code))
                 DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
             End If
             If i = 3 Then
@@ -1324,7 +1324,7 @@ L1:
             m = -1
             table = eanSupTableA
             If SubStr(upcEParityStr, i, 1) = "E" Then table = eanSupTableB
-            m = CInt(ndxf(table, eanSupTableBLen, code))
+            m = CInt(FindKey(table, eanSupTableBLen, code))
             DrawCode(g, "wbwb", table(m * 2 + 1))
         Next
         yGuardBarRight = pX
@@ -1361,12 +1361,12 @@ L1:
         Dim m As Integer
         Dim table() As String = eanSupTableA
         If SubStr(parity, 0, 1) = "E" Then table = eanSupTableB
-        m = CInt(ndxf(table, eanSupTableBLen, CStr(SubStr(text, 0, 1))))
+        m = CInt(FindKey(table, eanSupTableBLen, CStr(SubStr(text, 0, 1))))
         DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
         DrawCodeGuard(g, "wb", "11", ySupTop)
         table = eanSupTableA
         If SubStr(parity, 1, 1) = "E" Then table = eanSupTableB
-        m = CInt(ndxf(table, eanSupTableBLen, CStr(SubStr(text, 1, 1))))
+        m = CInt(FindKey(table, eanSupTableBLen, CStr(SubStr(text, 1, 1))))
         DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
         xSupRight = pX
     End Sub
@@ -1405,7 +1405,7 @@ L1:
         For j = 0 To 4
             table = eanSupTableA
             If SubStr(parity, j, 1) = "E" Then table = eanSupTableB
-            m = CInt(ndxf(table, eanSupTableBLen, CStr(SubStr(text, j, 1))))
+            m = CInt(FindKey(table, eanSupTableBLen, CStr(SubStr(text, j, 1))))
             DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
             If j < 4 Then DrawCodeGuard(g, "wb", "11", ySupTop)
         Next
@@ -1420,7 +1420,7 @@ L1:
         DrawCode(g, "bwbwbw", "wnnnnn")
         For i = 0 To Len(str) - 1
             code = SubStr(bcode, i, 1)
-            m = CInt(ndxf(bar25Table, bar25TableLen, code))
+            m = CInt(FindKey(bar25Table, bar25TableLen, code))
             If m >= 0 Then
                 ' Table patterns have five elements. The extra "n" is the narrow space that makes
                 ' each digit six elements and separates it from the next.
@@ -1434,7 +1434,7 @@ L1:
         Dim i, gap As Integer
         Dim m As Integer = 0
         Dim total As Integer = 0
-        DrawCode(g, "bwbwbwbwb", bar39Table(ndxf(bar39Table, bar39TableLen, "*") * 2 + 1))
+        DrawCode(g, "bwbwbwbwb", bar39Table(FindKey(bar39Table, bar39TableLen, "*") * 2 + 1))
         ' Gap between characters of Isize*Xsize pixels, at least 1, added after every character
         ' including the start.
         gap = Isize_def * Xsize_def
@@ -1443,7 +1443,7 @@ L1:
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
             ' Characters not in the table are skipped and add nothing to the check.
-            m = CInt(ndxf(bar39Table, bar39TableLen, code))
+            m = CInt(FindKey(bar39Table, bar39TableLen, code))
             If m > -1 Then
                 total = total + m
                 DrawCode(g, "bwbwbwbwb", bar39Table(m * 2 + 1))
@@ -1459,7 +1459,7 @@ L1:
             pX = pX + gap
             barCodeFinal = bcode & "" & bar39Table(m * 2)
         End If
-        DrawCode(g, "bwbwbwbwb", bar39Table(ndxf(bar39Table, bar39TableLen, "*") * 2 + 1))
+        DrawCode(g, "bwbwbwbwb", bar39Table(FindKey(bar39Table, bar39TableLen, "*") * 2 + 1))
     End Sub
     Private Sub EncodeBarcode11(ByVal g As Graphics)
         Dim code As String
@@ -1472,7 +1472,7 @@ L1:
         ' Check C weights the values 1 to 10 from the right, repeating, mod 11; "-" has value 10.
         ' Example "123-45": 5*1+4*2+10*3+3*4+2*5+1*6 = 71, and 71 mod 11 = 5.
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + ndxf(code11Table, code11TableLen, "" + SubStr(bcode, i, 1)) * weight
+            total = total + FindKey(code11Table, code11TableLen, "" + SubStr(bcode, i, 1)) * weight
             weight = weight + 1
             If weight = 11 Then weight = 1
         Next i
@@ -1482,14 +1482,14 @@ L1:
         ' upward. C thus counts as the rightmost character.
         total = check1
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + ndxf(code11Table, code11TableLen, "" + SubStr(bcode, i, 1)) * weight
+            total = total + FindKey(code11Table, code11TableLen, "" + SubStr(bcode, i, 1)) * weight
             weight = weight + 1
             If weight = 10 Then weight = 1
         Next i
         check2 = total Mod 11
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
-            m = CInt(ndxf(code11Table, code11TableLen, code))
+            m = CInt(FindKey(code11Table, code11TableLen, code))
             If m > -1 Then
                 ' Each table pattern has five elements, and the "n" adds the narrow space between
                 ' characters.
@@ -1513,19 +1513,19 @@ L1:
         Dim total As Integer = 0
         ' Start and stop come from BarCODABARStartChar and BarCODABARStopChar, A and B by default.
         ' The trailing "n" is the gap after each character and is left off after the stop.
-        DrawCode(g, "bwbwbwbw", codeBarTable(ndxf(codeBarTable, codeBarTableLen, "" & sCODABARStart) * 2 + 1) & "n")
+        DrawCode(g, "bwbwbwbw", codeBarTable(FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStart) * 2 + 1) & "n")
         ' The check covers the start, stop and data indexes: the sum mod 16, complemented to 16.
         ' Indexes run 0 to 9, - $ : / . + then A B C D, so the check is always one of the first
         ' 16.
-        total = ndxf(codeBarTable, codeBarTableLen, "" & sCODABARStart) + ndxf(codeBarTable, codeBarTableLen, "" & sCODABARStop)
+        total = FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStart) + FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStop)
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + ndxf(codeBarTable, codeBarTableLen, "" + SubStr(bcode, i, 1))
+            total = total + FindKey(codeBarTable, codeBarTableLen, "" + SubStr(bcode, i, 1))
         Next i
         check = total Mod 16
         If check <> 0 Then check = 16 - check
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
-            m = CInt(ndxf(codeBarTable, codeBarTableLen, code))
+            m = CInt(FindKey(codeBarTable, codeBarTableLen, code))
             If m > -1 Then
                 DrawCode(g, "bwbwbwbw", codeBarTable(m * 2 + 1) & "n")
             End If
@@ -1534,7 +1534,7 @@ L1:
             barCodeFinal = bcode & codeBarTable(check * 2)
             DrawCode(g, "bwbwbwbw", codeBarTable(check * 2 + 1) & "n")
         End If
-        DrawCode(g, "bwbwbwb", codeBarTable(ndxf(codeBarTable, codeBarTableLen, "" & sCODABARStop) * 2 + 1))
+        DrawCode(g, "bwbwbwb", codeBarTable(FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStop) * 2 + 1))
     End Sub
     Private Sub EncodeMSI(ByVal g As Graphics)
         Dim code As String
@@ -1554,19 +1554,19 @@ L1:
         ' the total to a multiple of 10. Example "1234": "24" * 2 = 48, 4+8 + 3+1 = 16, so the
         ' check is 4.
         For i = Len(bcode) - 1 To 0 Step -1
-            If Not toAdd Then number = number + Asc(ndxf(msiTable, msiTableLen, "" + SubStr(bcode, i, 1))) - 48
-            If toAdd Then numberStr = ndxf(msiTable, msiTableLen, "" + SubStr(bcode, i, 1)) & numberStr
+            If Not toAdd Then number = number + Asc(FindKey(msiTable, msiTableLen, "" + SubStr(bcode, i, 1))) - 48
+            If toAdd Then numberStr = FindKey(msiTable, msiTableLen, "" + SubStr(bcode, i, 1)) & numberStr
             toAdd = Not toAdd
         Next i
         numberStr = "" & Val(numberStr) * 2
         For i = Len(numberStr) - 1 To 0 Step -1
-            number = number + Asc(ndxf(msiTable, msiTableLen, "" + SubStr(numberStr, i, 1))) - 48
+            number = number + Asc(FindKey(msiTable, msiTableLen, "" + SubStr(numberStr, i, 1))) - 48
         Next
         check1 = number Mod 10
         If check1 <> 0 Then check1 = 10 - check1 ' calculate checksum
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
-            a = CInt(ndxf(msiTable, msiTableLen, code))
+            a = CInt(FindKey(msiTable, msiTableLen, code))
             If a > -1 Then
                 DrawCode(g, "bwbwbwbw", msiTable(a * 2 + 1))
             End If
@@ -1583,7 +1583,7 @@ L1:
         Dim i, gap, j As Integer
         Dim m As Integer = 0
         Dim total As Integer = 0
-        DrawCode(g, "bwbwbwbwb", bar39Table(ndxf(bar39Table, bar39TableLen, "*") * 2 + 1))
+        DrawCode(g, "bwbwbwbwb", bar39Table(FindKey(bar39Table, bar39TableLen, "*") * 2 + 1))
         gap = Isize_def * Xsize_def
         If gap = 0 Then gap = 1
         pX = pX + gap
@@ -1596,7 +1596,7 @@ L1:
                 pattern = bar39ExtTable(c)
                 For j = 0 To Len(pattern) - 1
                     ch1 = SubStr(pattern, j, 1)
-                    m = CInt(ndxf(bar39Table, bar39TableLen, ch1))
+                    m = CInt(FindKey(bar39Table, bar39TableLen, ch1))
                     If m > -1 Then
                         total = total + m
                         DrawCode(g, "bwbwbwbwb", bar39Table(m * 2 + 1))
@@ -1611,7 +1611,7 @@ L1:
             pX = pX + gap
             barCodeFinal = bcode & "" & bar39Table(m * 2)
         End If
-        DrawCode(g, "bwbwbwbwb", bar39Table(ndxf(bar39Table, bar39TableLen, "*") * 2 + 1))
+        DrawCode(g, "bwbwbwbwb", bar39Table(FindKey(bar39Table, bar39TableLen, "*") * 2 + 1))
     End Sub
     Private Sub EncodeCode93(ByVal g As Graphics)
         Dim code As String
@@ -1623,7 +1623,7 @@ L1:
         Dim number As Integer
         For i = 0 To Len(bcode)
             code = "" & SubStr(bcode, i, 1)
-            barCode = CInt(ndxf(code93Table, code93TableLen, code))
+            barCode = CInt(FindKey(code93Table, code93TableLen, code))
             If barCode > -1 Then
                 total = total + barCode
                 DrawCode(g, "bwbwbw", code93Table(barCode * 2 + 1))
@@ -1635,7 +1635,7 @@ L1:
         number = 1
         total = 0
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + ndxf(code93Table, code93TableLen, "" & SubStr(bcode, i, 1)) * number
+            total = total + FindKey(code93Table, code93TableLen, "" & SubStr(bcode, i, 1)) * number
             number = number + 1
             If number = 21 Then number = 1
         Next i
@@ -1643,7 +1643,7 @@ L1:
         number = 2
         total = checksum
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + ndxf(code93Table, code93TableLen, "" & SubStr(bcode, i, 1)) * number
+            total = total + FindKey(code93Table, code93TableLen, "" & SubStr(bcode, i, 1)) * number
             number = number + 1
             If number = 16 Then number = 1
         Next i
@@ -1673,13 +1673,13 @@ L1:
                 ext = code93ExtTable(c)
                 If Len(ext) = 3 Then
                     code = SubStr(ext, 0, 1) + SubStr(ext, 1, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     DrawCode(g, "bwbwbw", code93Table(m * 2 + 1))
                     code = SubStr(ext, 2, 1)
                 Else
                     code = SubStr(ext, 0, 1)
                 End If
-                m = CInt(ndxf(code93Table, code93TableLen, code))
+                m = CInt(FindKey(code93Table, code93TableLen, code))
                 total = total + m
                 DrawCode(g, "bwbwbw", code93Table(m * 2 + 1))
             End If
@@ -1695,10 +1695,10 @@ L1:
                 ' twice.
                 If Len(ext) = 3 Then
                     code = SubStr(ext, 0, 1) + SubStr(ext, 1, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     total = total + m * (number + 1)
                     code = SubStr(ext, 2, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     total = total + m * number
                     number = number + 1
                     If number = 21 Then number = 1
@@ -1706,7 +1706,7 @@ L1:
                     If number = 21 Then number = 1
                 Else
                     code = SubStr(ext, 0, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     total = total + m * number
                     number = number + 1
                     If number = 21 Then number = 1
@@ -1722,10 +1722,10 @@ L1:
                 ext = code93ExtTable(c)
                 If Len(ext) = 3 Then
                     code = SubStr(ext, 0, 1) + SubStr(ext, 1, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     total = total + m * (number + 1)
                     code = SubStr(ext, 2, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     total = total + m * number
                     number = number + 1
                     If number = 16 Then number = 1
@@ -1733,7 +1733,7 @@ L1:
                     If number = 16 Then number = 1
                 Else
                     code = SubStr(ext, 0, 1)
-                    m = CInt(ndxf(code93Table, code93TableLen, code))
+                    m = CInt(FindKey(code93Table, code93TableLen, code))
                     total = total + m * number
                     number = number + 1
                     If number = 16 Then number = 1
