@@ -463,7 +463,7 @@ Public Class Rbarcode1DWeb
     ''' index, or -1 when ch is not a key. The digit tables list "0" to "9" in order, so for a digit
     ''' the index equals its value, and the checksum code relies on that.
     ''' </summary>
-    Private Function FindKey(ByVal e() As String, ByVal size As Integer, ByVal ch As String) As Object
+    Private Function FindKey(ByVal e() As String, ByVal size As Integer, ByVal ch As String) As Integer
         Dim i As Integer
         For i = 0 To size - 1
             If e(i * 2) = ch Then
@@ -727,7 +727,7 @@ L1:
         If bCheckChar Then str = str & CStr(checkint)
         For i = 0 To Len(str) - 1
             code = "" & SubStr(str, i, 1)
-            barCode = CInt(FindKey(postnetTable, postnetTableLen, code))
+            barCode = FindKey(postnetTable, postnetTableLen, code)
             EncodePostnet(g, postnetTable(barCode * 2 + 1), pY)
         Next
         EncodePostnet(g, "1", pY)
@@ -777,8 +777,8 @@ L1:
         For i = 0 To Len(str) - 1 Step 2 ' draw pairs of bars
             code = "" & SubStr(str, i, 1)
             code2 = "" & SubStr(str, i + 1, 1)
-            m = CInt(FindKey(bar25Table, bar25TableLen, code))
-            n = CInt(FindKey(bar25Table, bar25TableLen, code2))
+            m = FindKey(bar25Table, bar25TableLen, code)
+            n = FindKey(bar25Table, bar25TableLen, code2)
 
             For a = 0 To 4
                 DrawCode(g, "b", "" & SubStr(bar25Table(m * 2 + 1), a, 1))
@@ -823,7 +823,7 @@ L1:
 
         For i = 0 To Len(str) - 1
             code = "" & SubStr(str, i, 1)
-            m = CInt(FindKey(bar25Table, bar25TableLen, code))
+            m = FindKey(bar25Table, bar25TableLen, code)
             If m >= 0 Then
                 For a = 0 To Len(bar25Table(m * 2 + 1)) - 1
                     DrawCode(g, "b", "" & SubStr(bar25Table(m * 2 + 1), a, 1))
@@ -852,10 +852,10 @@ L1:
             code = "" & SubStr(bcode, i, 1)
             m = -1
             If i <= 5 Then
-                m = CInt(FindKey(upcaTableA, upcaTableALen, code))
+                m = FindKey(upcaTableA, upcaTableALen, code)
                 DrawCode(g, "wbwb", upcaTableA(m * 2 + 1))
             Else
-                m = CInt(FindKey(upcaTableC, upcaTableCLen, code))
+                m = FindKey(upcaTableC, upcaTableCLen, code)
                 DrawCode(g, "bwbw", upcaTableC(m * 2 + 1))
             End If
             ' The centre guard follows the sixth digit, and the x positions saved around it bound
@@ -892,7 +892,7 @@ L1:
         ' B, while index 1 always uses table A. Example: first digit 0 gives "AAAAA", the same
         ' bars as UPC-A.
         parity = eanTableParity(CInt(Val(SubStr(bcode, 0, 1))))
-        m = CInt(FindKey(eanTableA, eanTableALen, "" + SubStr(bcode, 1, 1)))
+        m = FindKey(eanTableA, eanTableALen, "" + SubStr(bcode, 1, 1))
         DrawCode(g, "wbwb", eanTableA(m * 2 + 1))
         For i = 2 To 11
             code = "" & SubStr(bcode, i, 1)
@@ -901,10 +901,10 @@ L1:
                 table = eanTableA
                 If SubStr(parity, i - 2, 1) = "B" Then table = eanTableB
                 ' eanTableBLen serves both tables because A and B each hold 10 pairs.
-                m = CInt(FindKey(table, eanTableBLen, code))
+                m = FindKey(table, eanTableBLen, code)
                 DrawCode(g, "wbwb", table(m * 2 + 1))
             Else
-                m = CInt(FindKey(eanTableC, eanTableCLen, code))
+                m = FindKey(eanTableC, eanTableCLen, code)
                 DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
             End If
             If i = 6 Then
@@ -913,7 +913,7 @@ L1:
                 yGuardBarLeft = pX
             End If
         Next
-        m = CInt(FindKey(eanTableC, eanTableCLen, "" + SubStr(bcode, 12, 1)))
+        m = FindKey(eanTableC, eanTableCLen, "" + SubStr(bcode, 12, 1))
         DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
         yGuardBarRight = pX
         DrawCodeGuard(g, "bwb", "nnn", 0)
@@ -1252,10 +1252,10 @@ L1:
             ' Four left digits from table A and four right digits from table C, with no parity
             ' digit.
             If i <= 3 Then
-                m = CInt(FindKey(eanTableA, eanTableALen, code))
+                m = FindKey(eanTableA, eanTableALen, code)
                 DrawCode(g, "wbwb", eanTableA(m * 2 + 1))
             Else
-                m = CInt(FindKey(eanTableC, eanTableCLen, code))
+                m = FindKey(eanTableC, eanTableCLen, code)
                 DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
             End If
             If i = 3 Then
@@ -1324,7 +1324,7 @@ L1:
             m = -1
             table = eanSupTableA
             If SubStr(upcEParityStr, i, 1) = "E" Then table = eanSupTableB
-            m = CInt(FindKey(table, eanSupTableBLen, code))
+            m = FindKey(table, eanSupTableBLen, code)
             DrawCode(g, "wbwb", table(m * 2 + 1))
         Next
         yGuardBarRight = pX
@@ -1361,12 +1361,12 @@ L1:
         Dim m As Integer
         Dim table() As String = eanSupTableA
         If SubStr(parity, 0, 1) = "E" Then table = eanSupTableB
-        m = CInt(FindKey(table, eanSupTableBLen, CStr(SubStr(text, 0, 1))))
+        m = FindKey(table, eanSupTableBLen, CStr(SubStr(text, 0, 1)))
         DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
         DrawCodeGuard(g, "wb", "11", ySupTop)
         table = eanSupTableA
         If SubStr(parity, 1, 1) = "E" Then table = eanSupTableB
-        m = CInt(FindKey(table, eanSupTableBLen, CStr(SubStr(text, 1, 1))))
+        m = FindKey(table, eanSupTableBLen, CStr(SubStr(text, 1, 1)))
         DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
         xSupRight = pX
     End Sub
@@ -1405,7 +1405,7 @@ L1:
         For j = 0 To 4
             table = eanSupTableA
             If SubStr(parity, j, 1) = "E" Then table = eanSupTableB
-            m = CInt(FindKey(table, eanSupTableBLen, CStr(SubStr(text, j, 1))))
+            m = FindKey(table, eanSupTableBLen, CStr(SubStr(text, j, 1)))
             DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
             If j < 4 Then DrawCodeGuard(g, "wb", "11", ySupTop)
         Next
@@ -1420,7 +1420,7 @@ L1:
         DrawCode(g, "bwbwbw", "wnnnnn")
         For i = 0 To Len(str) - 1
             code = SubStr(bcode, i, 1)
-            m = CInt(FindKey(bar25Table, bar25TableLen, code))
+            m = FindKey(bar25Table, bar25TableLen, code)
             If m >= 0 Then
                 ' Table patterns have five elements. The extra "n" is the narrow space that makes
                 ' each digit six elements and separates it from the next.
@@ -1443,7 +1443,7 @@ L1:
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
             ' Characters not in the table are skipped and add nothing to the check.
-            m = CInt(FindKey(bar39Table, bar39TableLen, code))
+            m = FindKey(bar39Table, bar39TableLen, code)
             If m > -1 Then
                 total = total + m
                 DrawCode(g, "bwbwbwbwb", bar39Table(m * 2 + 1))
@@ -1489,7 +1489,7 @@ L1:
         check2 = total Mod 11
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
-            m = CInt(FindKey(code11Table, code11TableLen, code))
+            m = FindKey(code11Table, code11TableLen, code)
             If m > -1 Then
                 ' Each table pattern has five elements, and the "n" adds the narrow space between
                 ' characters.
@@ -1525,7 +1525,7 @@ L1:
         If check <> 0 Then check = 16 - check
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
-            m = CInt(FindKey(codeBarTable, codeBarTableLen, code))
+            m = FindKey(codeBarTable, codeBarTableLen, code)
             If m > -1 Then
                 DrawCode(g, "bwbwbwbw", codeBarTable(m * 2 + 1) & "n")
             End If
@@ -1566,7 +1566,7 @@ L1:
         If check1 <> 0 Then check1 = 10 - check1 ' calculate checksum
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
-            a = CInt(FindKey(msiTable, msiTableLen, code))
+            a = FindKey(msiTable, msiTableLen, code)
             If a > -1 Then
                 DrawCode(g, "bwbwbwbw", msiTable(a * 2 + 1))
             End If
@@ -1596,7 +1596,7 @@ L1:
                 pattern = bar39ExtTable(c)
                 For j = 0 To Len(pattern) - 1
                     ch1 = SubStr(pattern, j, 1)
-                    m = CInt(FindKey(bar39Table, bar39TableLen, ch1))
+                    m = FindKey(bar39Table, bar39TableLen, ch1)
                     If m > -1 Then
                         total = total + m
                         DrawCode(g, "bwbwbwbwb", bar39Table(m * 2 + 1))
@@ -1623,7 +1623,7 @@ L1:
         Dim number As Integer
         For i = 0 To Len(bcode)
             code = "" & SubStr(bcode, i, 1)
-            barCode = CInt(FindKey(code93Table, code93TableLen, code))
+            barCode = FindKey(code93Table, code93TableLen, code)
             If barCode > -1 Then
                 total = total + barCode
                 DrawCode(g, "bwbwbw", code93Table(barCode * 2 + 1))
@@ -1673,13 +1673,13 @@ L1:
                 ext = code93ExtTable(c)
                 If Len(ext) = 3 Then
                     code = SubStr(ext, 0, 1) + SubStr(ext, 1, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     DrawCode(g, "bwbwbw", code93Table(m * 2 + 1))
                     code = SubStr(ext, 2, 1)
                 Else
                     code = SubStr(ext, 0, 1)
                 End If
-                m = CInt(FindKey(code93Table, code93TableLen, code))
+                m = FindKey(code93Table, code93TableLen, code)
                 total = total + m
                 DrawCode(g, "bwbwbw", code93Table(m * 2 + 1))
             End If
@@ -1695,10 +1695,10 @@ L1:
                 ' twice.
                 If Len(ext) = 3 Then
                     code = SubStr(ext, 0, 1) + SubStr(ext, 1, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     total = total + m * (number + 1)
                     code = SubStr(ext, 2, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     total = total + m * number
                     number = number + 1
                     If number = 21 Then number = 1
@@ -1706,7 +1706,7 @@ L1:
                     If number = 21 Then number = 1
                 Else
                     code = SubStr(ext, 0, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     total = total + m * number
                     number = number + 1
                     If number = 21 Then number = 1
@@ -1722,10 +1722,10 @@ L1:
                 ext = code93ExtTable(c)
                 If Len(ext) = 3 Then
                     code = SubStr(ext, 0, 1) + SubStr(ext, 1, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     total = total + m * (number + 1)
                     code = SubStr(ext, 2, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     total = total + m * number
                     number = number + 1
                     If number = 16 Then number = 1
@@ -1733,7 +1733,7 @@ L1:
                     If number = 16 Then number = 1
                 Else
                     code = SubStr(ext, 0, 1)
-                    m = CInt(FindKey(code93Table, code93TableLen, code))
+                    m = FindKey(code93Table, code93TableLen, code)
                     total = total + m * number
                     number = number + 1
                     If number = 16 Then number = 1
