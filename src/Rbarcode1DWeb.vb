@@ -686,7 +686,7 @@ L1:
         Dim tshort3 As System.Drawing.PointF
 
         For i = 1 To Len(text)
-            code = CStr(SubStr(text, i - 1, 1))
+            code = SubStr(text, i - 1, 1)
             If code = "0" Then
                 tshort1 = New Pen(barfgcolor, 1.0!)
                 tshort2 = New System.Drawing.PointF(pX, upperY + (xTall - xShort))
@@ -718,7 +718,7 @@ L1:
         str = bcode
         EncodePostnet(g, "1", pY)
         For i = Len(bcode) - 1 To 0 Step -1
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             ' The pair index is the digit value, because postnetTable lists "0" to "9" in order.
             ctotal = ctotal + FindKey(postnetTable, postnetTableLen, code)
         Next
@@ -726,7 +726,7 @@ L1:
         If checkint <> 0 Then checkint = 10 - checkint
         If bCheckChar Then str = str & CStr(checkint)
         For i = 0 To Len(str) - 1
-            code = "" & SubStr(str, i, 1)
+            code = SubStr(str, i, 1)
             barCode = FindKey(postnetTable, postnetTableLen, code)
             EncodePostnet(g, postnetTable(barCode * 2 + 1), pY)
         Next
@@ -758,7 +758,7 @@ L1:
         Dim odd As Integer = 0
         doOdd = True
         For i = Len(str) - 1 To 0 Step -1
-            code = "" & SubStr(str, i, 1)
+            code = SubStr(str, i, 1)
             If doOdd Then
                 even = even + FindKey(bar25Table, bar25TableLen, code)
             Else
@@ -775,14 +775,14 @@ L1:
 
         ' The step of 2 relies on the even length set up above.
         For i = 0 To Len(str) - 1 Step 2 ' draw pairs of bars
-            code = "" & SubStr(str, i, 1)
-            code2 = "" & SubStr(str, i + 1, 1)
+            code = SubStr(str, i, 1)
+            code2 = SubStr(str, i + 1, 1)
             m = FindKey(bar25Table, bar25TableLen, code)
             n = FindKey(bar25Table, bar25TableLen, code2)
 
             For a = 0 To 4
-                DrawCode(g, "b", "" & SubStr(bar25Table(m * 2 + 1), a, 1))
-                DrawCode(g, "w", "" & SubStr(bar25Table(n * 2 + 1), a, 1))
+                DrawCode(g, "b", SubStr(bar25Table(m * 2 + 1), a, 1))
+                DrawCode(g, "w", SubStr(bar25Table(n * 2 + 1), a, 1))
             Next
         Next
         ' Stop pattern: wide bar, narrow space, narrow bar.
@@ -806,7 +806,7 @@ L1:
         Dim odds As Integer = 0
         doOdd = True
         For i = Len(str) - 1 To 0 Step -1
-            code = "" & SubStr(str, i, 1)
+            code = SubStr(str, i, 1)
             If doOdd Then
                 ' FindKey gives 0 to 9 for a digit, and Asc of that number's text minus 48 gives the
                 ' same value back.
@@ -822,11 +822,11 @@ L1:
         If bCheckChar Then str = str & CStr(number)
 
         For i = 0 To Len(str) - 1
-            code = "" & SubStr(str, i, 1)
+            code = SubStr(str, i, 1)
             m = FindKey(bar25Table, bar25TableLen, code)
             If m >= 0 Then
                 For a = 0 To Len(bar25Table(m * 2 + 1)) - 1
-                    DrawCode(g, "b", "" & SubStr(bar25Table(m * 2 + 1), a, 1))
+                    DrawCode(g, "b", SubStr(bar25Table(m * 2 + 1), a, 1))
                     DrawCode(g, "w", "w")
                 Next
             End If
@@ -849,7 +849,7 @@ L1:
         DrawCodeGuard(g, "bwb", "nnn", 0)
         xGuardBarLeft = pX
         For i = 0 To Len(bcode) - 1
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             m = -1
             If i <= 5 Then
                 m = FindKey(upcaTableA, upcaTableALen, code)
@@ -870,9 +870,9 @@ L1:
         DrawCodeGuard(g, "bwb", "nnn", 0)
         rightMargin2 = pX
         If bSup2 Then
-            EncodeSup2(g, CStr(SubStr(bcode, 1, 2)))
+            EncodeSup2(g, SubStr(bcode, 1, 2))
         ElseIf bSup5 Then
-            EncodeSup5(g, CStr(SubStr(bcode, 1, 5)))
+            EncodeSup5(g, SubStr(bcode, 1, 5))
         End If
     End Sub
     Private Sub EncodeEAN13(ByVal g As Graphics)
@@ -892,10 +892,10 @@ L1:
         ' B, while index 1 always uses table A. Example: first digit 0 gives "AAAAA", the same
         ' bars as UPC-A.
         parity = eanTableParity(CInt(Val(SubStr(bcode, 0, 1))))
-        m = FindKey(eanTableA, eanTableALen, "" + SubStr(bcode, 1, 1))
+        m = FindKey(eanTableA, eanTableALen, SubStr(bcode, 1, 1))
         DrawCode(g, "wbwb", eanTableA(m * 2 + 1))
         For i = 2 To 11
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             m = -1
             If i <= 6 Then
                 table = eanTableA
@@ -913,15 +913,15 @@ L1:
                 yGuardBarLeft = pX
             End If
         Next
-        m = FindKey(eanTableC, eanTableCLen, "" + SubStr(bcode, 12, 1))
+        m = FindKey(eanTableC, eanTableCLen, SubStr(bcode, 12, 1))
         DrawCode(g, "bwbw", eanTableC(m * 2 + 1))
         yGuardBarRight = pX
         DrawCodeGuard(g, "bwb", "nnn", 0)
         rightMargin2 = pX
         If bSup2 Then
-            EncodeSup2(g, CStr(SubStr(bcode, 2, 2)))
+            EncodeSup2(g, SubStr(bcode, 2, 2))
         ElseIf bSup5 Then
-            EncodeSup5(g, CStr(SubStr(bcode, 2, 5)))
+            EncodeSup5(g, SubStr(bcode, 2, 5))
         End If
     End Sub
     ''' <summary>
@@ -965,7 +965,7 @@ L1:
         Dim number_mod As Integer
 
         For i = 0 To Len(bcode) - 1
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             If code128Type = tCode128Type.code128C Then
                 code_128c = "" & code
                 ' Set C takes two digits per symbol; advancing i here makes the loop skip the
@@ -1024,8 +1024,8 @@ L1:
     Private Function GetCode128CodeSet(ByVal text As String, ByVal startPos As Integer) As tCode128Type
         Dim smartCode128 As tCode128Type
 
-        If Len(text) >= startPos + 4 AndAlso (IsNumber(CStr(SubStr(text, startPos, 1))) And IsNumber(CStr(SubStr(text, startPos + 1, 1))) And _
-                IsNumber(CStr(SubStr(text, startPos + 2, 1))) And IsNumber(CStr(SubStr(text, startPos + 3, 1)))) Then
+        If Len(text) >= startPos + 4 AndAlso (IsNumber(SubStr(text, startPos, 1)) And IsNumber(SubStr(text, startPos + 1, 1)) And _
+                IsNumber(SubStr(text, startPos + 2, 1)) And IsNumber(SubStr(text, startPos + 3, 1))) Then
             smartCode128 = tCode128Type.code128C
         ElseIf FindControlChar(text, startPos) < FindLowercase(text, startPos) Then
             smartCode128 = tCode128Type.code128A
@@ -1112,7 +1112,7 @@ L1:
             If code_set = tCode128Type.code128C Then
                 table = barCode128TableC
             End If
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             code = ConvertCharCode128(code)
             ' "_102" is drawn once, right after the start symbol, and takes position 1; data
             ' positions start at 2.
@@ -1126,7 +1126,7 @@ L1:
             If code_set = tCode128Type.code128C Then
                 bDone = False
                 code_128c = "" & code
-                If i < Len(bcode) - 1 AndAlso (IsNumber(code_128c) And IsNumber(CStr(SubStr(bcode, i + 1, 1)))) Then
+                If i < Len(bcode) - 1 AndAlso (IsNumber(code_128c) And IsNumber(SubStr(bcode, i + 1, 1))) Then
                     code_128c = code_128c & SubStr(bcode, i + 1, 1)
                     number = FindItem(barCode128TableC, barCode128TableCLen, code_128c)
                     If number >= 0 Then
@@ -1247,7 +1247,7 @@ L1:
         DrawCodeGuard(g, "bwb", "nnn", 0)
         xGuardBarLeft = pX
         For i = 0 To 7
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             m = -1
             ' Four left digits from table A and four right digits from table C, with no parity
             ' digit.
@@ -1268,9 +1268,9 @@ L1:
         DrawCodeGuard(g, "bwb", "nnn", 0)
         rightMargin2 = pX
         If bSup2 Then
-            EncodeSup2(g, CStr(SubStr(bcode, 2, 2)))
+            EncodeSup2(g, SubStr(bcode, 2, 2))
         ElseIf bSup5 Then
-            EncodeSup5(g, CStr(SubStr(bcode, 2, 5)))
+            EncodeSup5(g, SubStr(bcode, 2, 5))
         End If
     End Sub
     Private Sub EncodeUpcE(ByVal g As Graphics)
@@ -1320,7 +1320,7 @@ L1:
         If CDbl(sUPCESystem) = 1 Then upcEParityStr = upceSystem1Table(checkDigit)
 
         For i = 0 To Len(upceCode) - 1
-            code = "" & SubStr(upceCode, i, 1)
+            code = SubStr(upceCode, i, 1)
             m = -1
             table = eanSupTableA
             If SubStr(upcEParityStr, i, 1) = "E" Then table = eanSupTableB
@@ -1332,9 +1332,9 @@ L1:
         DrawCodeGuard(g, "wbwbwb", "nnnnnn", 0)
         rightMargin2 = pX
         If bSup2 Then
-            EncodeSup2(g, CStr(SubStr(upceCode, 0, 2)))
+            EncodeSup2(g, SubStr(upceCode, 0, 2))
         ElseIf bSup5 Then
-            EncodeSup5(g, CStr(SubStr(upceCode, 0, 5)))
+            EncodeSup5(g, SubStr(upceCode, 0, 5))
         End If
     End Sub
     ''' <summary>
@@ -1361,12 +1361,12 @@ L1:
         Dim m As Integer
         Dim table() As String = eanSupTableA
         If SubStr(parity, 0, 1) = "E" Then table = eanSupTableB
-        m = FindKey(table, eanSupTableBLen, CStr(SubStr(text, 0, 1)))
+        m = FindKey(table, eanSupTableBLen, SubStr(text, 0, 1))
         DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
         DrawCodeGuard(g, "wb", "11", ySupTop)
         table = eanSupTableA
         If SubStr(parity, 1, 1) = "E" Then table = eanSupTableB
-        m = FindKey(table, eanSupTableBLen, CStr(SubStr(text, 1, 1)))
+        m = FindKey(table, eanSupTableBLen, SubStr(text, 1, 1))
         DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
         xSupRight = pX
     End Sub
@@ -1405,7 +1405,7 @@ L1:
         For j = 0 To 4
             table = eanSupTableA
             If SubStr(parity, j, 1) = "E" Then table = eanSupTableB
-            m = FindKey(table, eanSupTableBLen, CStr(SubStr(text, j, 1)))
+            m = FindKey(table, eanSupTableBLen, SubStr(text, j, 1))
             DrawCodeGuard(g, "wbwb", table(m * 2 + 1), ySupTop)
             If j < 4 Then DrawCodeGuard(g, "wb", "11", ySupTop)
         Next
@@ -1472,7 +1472,7 @@ L1:
         ' Check C weights the values 1 to 10 from the right, repeating, mod 11; "-" has value 10.
         ' Example "123-45": 5*1+4*2+10*3+3*4+2*5+1*6 = 71, and 71 mod 11 = 5.
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + FindKey(code11Table, code11TableLen, "" + SubStr(bcode, i, 1)) * weight
+            total = total + FindKey(code11Table, code11TableLen, SubStr(bcode, i, 1)) * weight
             weight = weight + 1
             If weight = 11 Then weight = 1
         Next i
@@ -1482,7 +1482,7 @@ L1:
         ' upward. C thus counts as the rightmost character.
         total = check1
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + FindKey(code11Table, code11TableLen, "" + SubStr(bcode, i, 1)) * weight
+            total = total + FindKey(code11Table, code11TableLen, SubStr(bcode, i, 1)) * weight
             weight = weight + 1
             If weight = 10 Then weight = 1
         Next i
@@ -1519,7 +1519,7 @@ L1:
         ' 16.
         total = FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStart) + FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStop)
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + FindKey(codeBarTable, codeBarTableLen, "" + SubStr(bcode, i, 1))
+            total = total + FindKey(codeBarTable, codeBarTableLen, SubStr(bcode, i, 1))
         Next i
         check = total Mod 16
         If check <> 0 Then check = 16 - check
@@ -1554,13 +1554,13 @@ L1:
         ' the total to a multiple of 10. Example "1234": "24" * 2 = 48, 4+8 + 3+1 = 16, so the
         ' check is 4.
         For i = Len(bcode) - 1 To 0 Step -1
-            If Not toAdd Then number = number + Asc(FindKey(msiTable, msiTableLen, "" + SubStr(bcode, i, 1))) - 48
-            If toAdd Then numberStr = FindKey(msiTable, msiTableLen, "" + SubStr(bcode, i, 1)) & numberStr
+            If Not toAdd Then number = number + Asc(FindKey(msiTable, msiTableLen, SubStr(bcode, i, 1))) - 48
+            If toAdd Then numberStr = FindKey(msiTable, msiTableLen, SubStr(bcode, i, 1)) & numberStr
             toAdd = Not toAdd
         Next i
         numberStr = "" & Val(numberStr) * 2
         For i = Len(numberStr) - 1 To 0 Step -1
-            number = number + Asc(FindKey(msiTable, msiTableLen, "" + SubStr(numberStr, i, 1))) - 48
+            number = number + Asc(FindKey(msiTable, msiTableLen, SubStr(numberStr, i, 1))) - 48
         Next
         check1 = number Mod 10
         If check1 <> 0 Then check1 = 10 - check1 ' calculate checksum
@@ -1622,7 +1622,7 @@ L1:
         DrawCode(g, "bwbwbw", "111141")
         Dim number As Integer
         For i = 0 To Len(bcode)
-            code = "" & SubStr(bcode, i, 1)
+            code = SubStr(bcode, i, 1)
             barCode = FindKey(code93Table, code93TableLen, code)
             If barCode > -1 Then
                 total = total + barCode
@@ -1635,7 +1635,7 @@ L1:
         number = 1
         total = 0
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + FindKey(code93Table, code93TableLen, "" & SubStr(bcode, i, 1)) * number
+            total = total + FindKey(code93Table, code93TableLen, SubStr(bcode, i, 1)) * number
             number = number + 1
             If number = 21 Then number = 1
         Next i
@@ -1643,7 +1643,7 @@ L1:
         number = 2
         total = checksum
         For i = Len(bcode) - 1 To 0 Step -1
-            total = total + FindKey(code93Table, code93TableLen, "" & SubStr(bcode, i, 1)) * number
+            total = total + FindKey(code93Table, code93TableLen, SubStr(bcode, i, 1)) * number
             number = number + 1
             If number = 16 Then number = 1
         Next i
@@ -1762,8 +1762,8 @@ L1:
         Dim b As String
         Dim p As String
         For i = 0 To Len(binary) - 1
-            b = CStr(SubStr(binary, i, 1))
-            p = CStr(SubStr(pattern, i, 1))
+            b = SubStr(binary, i, 1)
+            p = SubStr(pattern, i, 1)
             If p = "n" Then
                 DrawOneBar(g, narrowBar, b = "b", bar_H)
             End If
@@ -1794,9 +1794,8 @@ L1:
     ''' of an error, so a look-ahead at i+1 on the last character gets "" and finds nothing in the
     ''' tables.
     ''' </summary>
-    Private Function SubStr(ByVal text As String, ByVal start As Integer, ByVal length As Integer) As Object
-        Dim res As Object = Mid(text, start + 1, length)
-        Return res
+    Private Function SubStr(ByVal text As String, ByVal start As Integer, ByVal length As Integer) As String
+        Return Mid(text, start + 1, length)
     End Function
     ''' <summary>
     ''' Raises iCurExtraHeight for these elements only, so guard bars reach xGuardBarHeight pixels
@@ -2023,17 +2022,17 @@ L1:
                 ' the left and centre guards, and digits 8 to 13 between the centre and right
                 ' guards.
                 pt1 = New System.Drawing.PointF(leftMargin - iCharWidth - 2, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 0, 1)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 0, 1), textFont, drawBrush, pt1)
                 guardBarWidth = xGuardBarRight - xGuardBarLeft
-                myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 1, 6)), textFont).Width) / 2)
+                myX = CInt((guardBarWidth - g.MeasureString(SubStr(barCodeFinal, 1, 6), textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(xGuardBarLeft + myX, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 1, 6)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 1, 6), textFont, drawBrush, pt1)
                 guardBarWidth = yGuardBarRight - yGuardBarLeft
-                myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 7, 6)), textFont).Width) / 2)
+                myX = CInt((guardBarWidth - g.MeasureString(SubStr(barCodeFinal, 7, 6), textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(yGuardBarLeft + myX, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 7, 6)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 7, 6), textFont, drawBrush, pt1)
                 pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
@@ -2043,20 +2042,20 @@ L1:
                 ' For UPC-A the first digit goes left of the symbol and digits 2 to 6 and 7 to 11
                 ' go between the guards. The last digit goes right of rightMargin2.
                 pt1 = New System.Drawing.PointF(leftMargin - iCharWidth, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 0, 1)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 0, 1), textFont, drawBrush, pt1)
                 guardBarWidth = xGuardBarRight - xGuardBarLeft
-                myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 1, 5)), textFont).Width) / 2)
+                myX = CInt((guardBarWidth - g.MeasureString(SubStr(barCodeFinal, 1, 5), textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(xGuardBarLeft + myX, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 1, 5)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 1, 5), textFont, drawBrush, pt1)
 
                 guardBarWidth = yGuardBarRight - yGuardBarLeft
-                myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 6, 5)), textFont).Width) / 2)
+                myX = CInt((guardBarWidth - g.MeasureString(SubStr(barCodeFinal, 6, 5), textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(yGuardBarLeft + myX, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 6, 5)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 6, 5), textFont, drawBrush, pt1)
                 pt1 = New System.Drawing.PointF(rightMargin2 + 3, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(barCodeFinal, 11, 2)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(barCodeFinal, 11, 2), textFont, drawBrush, pt1)
                 pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
@@ -2064,16 +2063,16 @@ L1:
             If BarType = tbarType.EAN8 And bDrawGuardBars And Len(barCodeFinal) >= 8 Then
                 myX = 0
                 guardBarWidth = xGuardBarRight - xGuardBarLeft
-                myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 0, 4)), textFont).Width) / 2)
+                myX = CInt((guardBarWidth - g.MeasureString(SubStr(barCodeFinal, 0, 4), textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(xGuardBarLeft + myX, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(bcode, 0, 4)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(bcode, 0, 4), textFont, drawBrush, pt1)
 
                 guardBarWidth = yGuardBarRight - yGuardBarLeft
-                myX = CInt((guardBarWidth - g.MeasureString(CStr(SubStr(barCodeFinal, 4, 4)), textFont).Width) / 2)
+                myX = CInt((guardBarWidth - g.MeasureString(SubStr(barCodeFinal, 4, 4), textFont).Width) / 2)
                 If myX < 0 Then myX = 0
                 pt1 = New System.Drawing.PointF(yGuardBarLeft + myX, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(bcode, 4, 4)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(bcode, 4, 4), textFont, drawBrush, pt1)
                 pY = CInt(barHeightX + iTextHeight + 1 + topMargin)
                 Exit Sub
             End If
@@ -2083,7 +2082,7 @@ L1:
                 ' UPC-E prints the first digit of Code on the left and the six compressed digits
                 ' centred across the whole symbol.
                 pt1 = New System.Drawing.PointF(leftMargin - iCharWidth - 2, barHeightX + 4 + topMargin)
-                g.DrawString(CStr(SubStr(bcode, 0, 1)), textFont, drawBrush, pt1)
+                g.DrawString(SubStr(bcode, 0, 1), textFont, drawBrush, pt1)
                 guardBarWidth = yGuardBarRight - xGuardBarLeft
                 myX = CInt((guardBarWidth - g.MeasureString(barCodeFinal, textFont).Width) / 2)
                 If myX < 0 Then myX = 0
