@@ -967,7 +967,7 @@ L1:
         For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
             If code128Type = tCode128Type.code128C Then
-                code_128c = "" & code
+                code_128c = code
                 ' Set C takes two digits per symbol; advancing i here makes the loop skip the
                 ' second one.
                 i = i + 1
@@ -1125,7 +1125,7 @@ L1:
 
             If code_set = tCode128Type.code128C Then
                 bDone = False
-                code_128c = "" & code
+                code_128c = code
                 If i < Len(bcode) - 1 AndAlso (IsNumber(code_128c) And IsNumber(SubStr(bcode, i + 1, 1))) Then
                     code_128c = code_128c & SubStr(bcode, i + 1, 1)
                     number = FindItem(barCode128TableC, barCode128TableCLen, code_128c)
@@ -1457,7 +1457,7 @@ L1:
             m = total Mod 43
             DrawCode(g, "bwbwbwbwb", bar39Table(m * 2 + 1))
             pX = pX + gap
-            barCodeFinal = bcode & "" & bar39Table(m * 2)
+            barCodeFinal = bcode & bar39Table(m * 2)
         End If
         DrawCode(g, "bwbwbwbwb", bar39Table(FindKey(bar39Table, bar39TableLen, "*") * 2 + 1))
     End Sub
@@ -1513,11 +1513,11 @@ L1:
         Dim total As Integer = 0
         ' Start and stop come from BarCODABARStartChar and BarCODABARStopChar, A and B by default.
         ' The trailing "n" is the gap after each character and is left off after the stop.
-        DrawCode(g, "bwbwbwbw", codeBarTable(FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStart) * 2 + 1) & "n")
+        DrawCode(g, "bwbwbwbw", codeBarTable(FindKey(codeBarTable, codeBarTableLen, sCODABARStart) * 2 + 1) & "n")
         ' The check covers the start, stop and data indexes: the sum mod 16, complemented to 16.
         ' Indexes run 0 to 9, - $ : / . + then A B C D, so the check is always one of the first
         ' 16.
-        total = FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStart) + FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStop)
+        total = FindKey(codeBarTable, codeBarTableLen, sCODABARStart) + FindKey(codeBarTable, codeBarTableLen, sCODABARStop)
         For i = Len(bcode) - 1 To 0 Step -1
             total = total + FindKey(codeBarTable, codeBarTableLen, SubStr(bcode, i, 1))
         Next i
@@ -1534,7 +1534,7 @@ L1:
             barCodeFinal = bcode & codeBarTable(check * 2)
             DrawCode(g, "bwbwbwbw", codeBarTable(check * 2 + 1) & "n")
         End If
-        DrawCode(g, "bwbwbwb", codeBarTable(FindKey(codeBarTable, codeBarTableLen, "" & sCODABARStop) * 2 + 1))
+        DrawCode(g, "bwbwbwb", codeBarTable(FindKey(codeBarTable, codeBarTableLen, sCODABARStop) * 2 + 1))
     End Sub
     Private Sub EncodeMSI(ByVal g As Graphics)
         Dim code As String
@@ -1609,7 +1609,7 @@ L1:
             m = total Mod 43
             DrawCode(g, "bwbwbwbwb", bar39Table(m * 2 + 1))
             pX = pX + gap
-            barCodeFinal = bcode & "" & bar39Table(m * 2)
+            barCodeFinal = bcode & bar39Table(m * 2)
         End If
         DrawCode(g, "bwbwbwbwb", bar39Table(FindKey(bar39Table, bar39TableLen, "*") * 2 + 1))
     End Sub
