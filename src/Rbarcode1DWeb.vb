@@ -524,8 +524,7 @@ Public Class Rbarcode1DWeb
         If checkint <> 0 Then
             checkint = 10 - checkint
         End If
-        checkFor25 = "" & checkint
-        Return checkFor25
+        Return CStr(checkint)
     End Function
     Public Sub InitializeComponents()
         Me.Width = New System.Web.UI.WebControls.Unit(200)
@@ -1039,7 +1038,6 @@ L1:
     ''' "_102", so these symbols can be written inline.
     ''' </summary>
     Private Function ConvertCharCode128(ByVal ch1 As String) As String
-        Dim ch As String
         Dim CHR202 As String = "" & Chr(202)
         Dim CHR197 As String = "" & Chr(197)
         Dim CHR196 As String = "" & Chr(196)
@@ -1051,13 +1049,10 @@ L1:
         If ch1 = CHR200 Then ch1 = "_100"
         If ch1 = CHR197 Then ch1 = "_97"
         If ch1 = CHR196 Then ch1 = "_96"
-        ch = ch1
-        Return ch
+        Return ch1
     End Function
     Private Function IsNumber(ByVal ch As String) As Boolean
-        Dim isNum As Boolean = False
-        If ch >= "0" And ch <= "9" Then isNum = True
-        Return isNum
+        Return ch >= "0" And ch <= "9"
     End Function
     ''' <summary>
     ''' Always starts in set C followed by "_102" (value 102), then switches sets as the data
@@ -1412,13 +1407,12 @@ L1:
         xSupRight = pX
     End Sub
     Private Sub EncodeMat25(ByVal g As Graphics)
-        Dim code, str As String
+        Dim code As String
         Dim i As Integer
         Dim m As Integer = 0
-        str = bcode
         ' Start and stop use the same pattern.
         DrawCode(g, "bwbwbw", "wnnnnn")
-        For i = 0 To Len(str) - 1
+        For i = 0 To Len(bcode) - 1
             code = SubStr(bcode, i, 1)
             m = FindKey(bar25Table, bar25TableLen, code)
             If m >= 0 Then
